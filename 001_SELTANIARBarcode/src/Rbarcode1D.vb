@@ -596,7 +596,7 @@ Public Class Rbarcode1D
         codabar = Split("0ünnnnnwwü1ünnnnwwnü2ünnnwnnwü3üwwnnnnnü4ünnwnnwnü5üwnnnnwnü6ünwnnnnwü7ünwnnwnnü8ünwwnnnnü9üwnnwnnnü-ünnnwwnnü$ünnwwnnnü:üwnnnwnwü/üwnwnnnwü.üwnwnwnnü+ünnwnwnwüAünnwwnwnüBünwnwnnwüCünnnwnwwüDünnnwwwn", "ü", -1, CompareMethod.Binary)
         codabar_size = 20
         ' Code93
-        code93 = Split("0ü131112ü1ü111213ü2ü111312ü3ü111411ü4ü121113ü5ü121212ü6ü121311ü7ü111114ü8ü131211ü9ü141111üAü211113üBü211212üCü211311üDü221112üEü221211üFü231111üGü112113üHü112212üIü112311üJü122112üKü132111üLü111123üMü111222üNü111321üOü121122üPü131121üQü212112üRü212211üSü211122üTü211221üUü221121üVü222111üWü112122üXü112221üYü112121üZü123111ü-ü121131ü.ü311112ü ü311211ü$ü321111ü/ü112131ü+ü113121ü%ü211131ü_1ü121211ü_2ü312111ü_3ü311121ü_4ü122211", "ü", -1, CompareMethod.Binary)
+        code93 = Split("0ü131112ü1ü111213ü2ü111312ü3ü111411ü4ü121113ü5ü121212ü6ü121311ü7ü111114ü8ü131211ü9ü141111üAü211113üBü211212üCü211311üDü221112üEü221211üFü231111üGü112113üHü112212üIü112311üJü122112üKü132111üLü111123üMü111222üNü111321üOü121122üPü131121üQü212112üRü212211üSü211122üTü211221üUü221121üVü222111üWü112122üXü112221üYü122121üZü123111ü-ü121131ü.ü311112ü ü311211ü$ü321111ü/ü112131ü+ü113121ü%ü211131ü_1ü121221ü_2ü312111ü_3ü311121ü_4ü122211", "ü", -1, CompareMethod.Binary)
         code93_size = 47
         ' UPC-A
         UPCA_left = Split("0ü3211ü1ü2221ü2ü2122ü3ü1411ü4ü1132ü5ü1231ü6ü1114ü7ü1312ü8ü1213ü9ü3112", "ü", -1, CompareMethod.Binary)
@@ -630,9 +630,9 @@ Public Class Rbarcode1D
         ' Code128
         code128_pattern = Split("212222ü222122ü222221ü121223ü121322ü131222ü122213ü122312ü132212ü221213ü221312ü231212ü112232ü122132ü122231ü113222ü123122ü123221ü223211ü221132ü221231ü213212ü223112ü312131ü311222ü321122ü321221ü312212ü322112ü322211ü212123ü212321ü232121ü111323ü131123ü131321ü112313ü132113ü132311ü211313ü231113ü231311ü112133ü112331ü132131ü113123ü113321ü133121ü313121ü211331ü231131ü213113ü213311ü213131ü311123ü311321ü331121ü312113ü312311ü332111ü314111ü221411ü431111ü111224ü111422ü121124ü121421ü141122ü141221ü112214ü112412ü122114ü122411ü142112ü142211ü241211ü221114ü413111ü241112ü134111ü111242ü121142ü121241ü114212ü124112ü124211ü411212ü421112ü421211ü212141ü214121ü412121ü111143ü111341ü131141ü114113ü114311ü411113ü411311ü113141ü114131ü311141ü411131", "ü", -1, CompareMethod.Binary)
         code128_pattern_size = 103
-        code128abc = Split(" ü!ü\""ü#ü$ü%ü&ü'ü(ü)ü*ü+ü,ü-ü.ü/ü0ü1ü2ü3ü4ü5ü6ü7ü8ü9ü:ü;ü<ü=ü>ü?ü@üAüBüCüDüEüFüGüHüIüJüKüLüMüNüOüPüQüRüSüTüUüVüWüXüYüZü[ü\\ü]ü^ü_ü" & Chr(0) & Chr(1) & Chr(2) & Chr(3) & Chr(4) & Chr(5) & Chr(6) & Chr(7) & Chr(8) & Chr(9) & Chr(10) & Chr(11) & Chr(12) & Chr(13) & Chr(14) & Chr(15) & Chr(16) & Chr(17) & Chr(18) & Chr(19) & Chr(20) & Chr(21) & Chr(22) & Chr(23) & Chr(24) & Chr(25) & Chr(26) & Chr(27) & Chr(28) & Chr(29) & Chr(30) & Chr(31) & "_96ü_97ü_98ü_99ü_100ü_101ü_102", "ü", -1, CompareMethod.Binary)
-        code128abc_size = 71
-        code128subsetB = Split(" ü!ü\""ü#ü$ü%ü&ü'ü(ü)ü*ü+ü,ü-ü.ü/ü0ü1ü2ü3ü4ü5ü6ü7ü8ü9ü:ü;ü<ü=ü>ü?ü@üAüBüCüDüEüFüGüHüIüJüKüLüMüNüOüPüQüRüSüTüUüVüWüXüYüZü[ü\\ü]ü^ü_ü`üaübücüdüeüfügühüiüjükülümünüoüpüqürüsütüuüvüwüxüyüzü{ü_92ü}ü~ü_95ü_96ü_97ü_98ü_99ü_100ü_101ü_102", "ü", -1, CompareMethod.Binary)
+        code128abc = Split(" ü!ü""ü#ü$ü%ü&ü'ü(ü)ü*ü+ü,ü-ü.ü/ü0ü1ü2ü3ü4ü5ü6ü7ü8ü9ü:ü;ü<ü=ü>ü?ü@üAüBüCüDüEüFüGüHüIüJüKüLüMüNüOüPüQüRüSüTüUüVüWüXüYüZü[ü\ü]ü^ü_ü" & Chr(0) & "ü" & Chr(1) & "ü" & Chr(2) & "ü" & Chr(3) & "ü" & Chr(4) & "ü" & Chr(5) & "ü" & Chr(6) & "ü" & Chr(7) & "ü" & Chr(8) & "ü" & Chr(9) & "ü" & Chr(10) & "ü" & Chr(11) & "ü" & Chr(12) & "ü" & Chr(13) & "ü" & Chr(14) & "ü" & Chr(15) & "ü" & Chr(16) & "ü" & Chr(17) & "ü" & Chr(18) & "ü" & Chr(19) & "ü" & Chr(20) & "ü" & Chr(21) & "ü" & Chr(22) & "ü" & Chr(23) & "ü" & Chr(24) & "ü" & Chr(25) & "ü" & Chr(26) & "ü" & Chr(27) & "ü" & Chr(28) & "ü" & Chr(29) & "ü" & Chr(30) & "ü" & Chr(31) & "ü_96ü_97ü_98ü_99ü_100ü_101ü_102", "ü", -1, CompareMethod.Binary)
+        code128abc_size = 103
+        code128subsetB = Split(" ü!ü""ü#ü$ü%ü&ü'ü(ü)ü*ü+ü,ü-ü.ü/ü0ü1ü2ü3ü4ü5ü6ü7ü8ü9ü:ü;ü<ü=ü>ü?ü@üAüBüCüDüEüFüGüHüIüJüKüLüMüNüOüPüQüRüSüTüUüVüWüXüYüZü[ü\ü]ü^ü_ü`üaübücüdüeüfügühüiüjükülümünüoüpüqürüsütüuüvüwüxüyüzü{ü|ü}ü~ü_95ü_96ü_97ü_98ü_99ü_100ü_101ü_102", "ü", -1, CompareMethod.Binary)
         code128subsetB_size = 103
         code128subsetC = Split("00ü01ü02ü03ü04ü05ü06ü07ü08ü09ü10ü11ü12ü13ü14ü15ü16ü17ü18ü19ü20ü21ü22ü23ü24ü25ü26ü27ü28ü29ü30ü31ü32ü33ü34ü35ü36ü37ü38ü39ü40ü41ü42ü43ü44ü45ü46ü47ü48ü49ü50ü51ü52ü53ü54ü55ü56ü57ü58ü59ü60ü61ü62ü63ü64ü65ü66ü67ü68ü69ü70ü71ü72ü73ü74ü75ü76ü77ü78ü79ü80ü81ü82ü83ü84ü85ü86ü87ü88ü89ü90ü91ü92ü93ü94ü95ü96ü97ü98ü99ü_100ü_101ü_102", "ü", -1, CompareMethod.Binary)
         code128subsetC_size = 103
@@ -982,9 +982,9 @@ L1:
         paintedEndPosition = paintedPosition
 
         If iBarSupplement2 Then
-            paintSup2(g, CStr(substr(iCode, 1, 3)))
+            paintSup2(g, CStr(substr(iCode, 1, 2)))
         ElseIf iBarSupplement5 Then
-            paintSup5(g, CStr(substr(iCode, 1, 6)))
+            paintSup5(g, CStr(substr(iCode, 1, 5)))
         End If
 
     End Sub
@@ -1284,7 +1284,7 @@ L1:
 
             ' The value-102 symbol goes right after the start code, only once, and takes
             ' checksum weight 1.
-            If (i = 0) Then
+            If (iSum = 105) Then
                 iSum4 = getPos(code128subsetC, code128subsetC_size, "_102")
                 paint_text(g, "bwbwbw", code128_pattern(iSum4))
                 iSum = iSum + iSum4 * iChecksum2
@@ -1349,7 +1349,7 @@ L1:
                     actualSet = Code128NextcodePos(iCode, i)
                     L = getPos(code128subsetC, code128subsetC_size, "_100")
                     If (actualSet = tCode128Type.code128A) Then
-                        iSum4 = getPos(code128subsetC, code128subsetC_size, "_101")
+                        L = getPos(code128subsetC, code128subsetC_size, "_101")
                     End If
                     paint_text(g, "bwbwbw", code128_pattern(L))
                     iSum = iSum + L * iChecksum2
@@ -2017,7 +2017,7 @@ L1:
                     ' Counting from the right, the letter comes before its shift token. So the
                     ' letter takes the current weight, the token takes the next one, and the
                     ' weight advances twice with wraparound.
-                    iSum = iSum + L * (weight + 1)
+                    iSum = iSum + L * (weight Mod 20 + 1)
                     newChar = substr(extChars, 2, 1)
                     L = Codabar_getPos(code93, code93_size, newChar)
                     iSum = iSum + L * weight
@@ -2050,7 +2050,7 @@ L1:
                 If Len(extChars) = 3 Then
                     newChar = substr(extChars, 0, 1) + substr(extChars, 1, 1)
                     L = Codabar_getPos(code93, code93_size, newChar)
-                    iSum = iSum + L * (weight + 1)
+                    iSum = iSum + L * (weight Mod 15 + 1)
                     newChar = substr(extChars, 2, 1)
                     L = Codabar_getPos(code93, code93_size, newChar)
                     iSum = iSum + L * weight
@@ -2244,7 +2244,7 @@ L1:
             For position1 = 0 To lastIndex
                 asciiValue = Asc(substr(iCode, position1, 1))
                 If asciiValue <= 128 Then
-                    newChar = code39ext_map(asciiValue + 2)
+                    newChar = code39ext_map(asciiValue)
                     finalchars = finalchars + Len(newChar)
                 End If
             Next position1
@@ -2299,6 +2299,7 @@ L1:
         g.Clear(iBarBackColor)
         ' Paint code
         BarcodeChecksum_Digits = ""
+        paintedSupplementText = ""
 
 
         Call CalculatePrintingInfo()
@@ -2402,7 +2403,7 @@ L1:
 
             ' For EAN-13, the first digit goes left of the left margin, and digits 1–6 and
             ' 7–12 are each centred under their half between the guards.
-            If Me.BarType = tbarType.EAN13 And iBarguardBars And Len(BarcodeChecksum_Digits) * wt >= 13 Then
+            If Me.BarType = tbarType.EAN13 And iBarguardBars And Len(BarcodeChecksum_Digits) >= 13 Then
                 iChecksum = 0
                 textLocation = New PointF(iBarleftMargin - wt - 2, paintedBarHeight + 4 + iBartopMargin)
                 g.DrawString(CStr(substr(BarcodeChecksum_Digits, 0, 1)), iBarFont, bgBrush, textLocation)
