@@ -345,10 +345,7 @@ namespace SELTANIA.RMaxicode
 			bc.getMaxicode().paint(bmpGraphics);
 			bc.getMaxicode().setAutoResize(true);
             // Draw the Bitmap to the printer graphics (in order to scale)
-            graphics.DrawImage(bitmap, 
-                    new Rectangle(0, 0, destWidth, destHeight), 
-                    new Rectangle(0, 0, bc.getMaxicode().getPreferredSize().Width, bc.getMaxicode().getPreferredSize().Height),
-                    GraphicsUnit.Pixel);
+            graphics.DrawImage(bitmap, new Rectangle(0, 0, destWidth, destHeight));
 			
 		}
 		
