@@ -196,7 +196,10 @@ namespace SELTANIA.RMaxicode
 		{
 			if (autoResize) {
 				size = getPreferredSize();
-				if (owner.Size != size) owner.Size = size;
+				if (owner.Size != size) {
+					owner.Size = size;
+					owner.Invalidate();
+				}
 			}
 			if (redraw || codewords == null) {
 				codewords = encode();
