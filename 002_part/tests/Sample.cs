@@ -6,6 +6,10 @@ using SELTANIA.RSS;
 using Xunit;
 using ZXing;
 
+// Mono's text drawing (libgdiplus and pango) is not safe across threads: the test classes,
+// which all paint text, run one after another.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
 /// <summary>
 /// Sets up a barcode as the example program does and reads back what it saves.
 /// </summary>
