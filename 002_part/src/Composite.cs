@@ -19,14 +19,7 @@ namespace SELTANIA.RSS
 		internal const int CC_B = 2;
 		internal const int CC_C = 3;
 
-		// Modes of the general-purpose field, each also the smallest mode a character needs.
-		private const int NUMERIC = 1;
-		private const int ALPHANUMERIC = 2;
-		private const int ISO646 = 3;
-
 		private const char FNC1 = '#';
-		private const string ALPHA_PUNCTUATION = "*,-./";
-		private const string ISO_PUNCTUATION = "!\"%&'()*+,-./:;<=>?_ ";
 
 		// The 16 letters with a 4-bit code in AI 90's compact form (for a leading number under 31).
 		private const string AI90_LETTERS = "BDHIJKLNPQRSTVWZ";
@@ -396,147 +389,19 @@ namespace SELTANIA.RSS
 			return true;
 		}
 
-		/// <summary>The smallest mode that holds c: NUMERIC (digits and FNC1), ALPHANUMERIC or ISO646.</summary>
-		private static int set(char c)
-		{
-			if (c == FNC1 || (c >= '0' && c <= '9'))
-			{
-				return NUMERIC;
-			}
-			if ((c >= 'A' && c <= 'Z') || ALPHA_PUNCTUATION.IndexOf(c) >= 0)
-			{
-				return ALPHANUMERIC;
-			}
-			return ISO646;
-		}
-
-		/// <summary>Whether the count characters of s from i all exist and each is held by set1 or set2.</summary>
-		private static bool next(string s, int i, int count, int set1, int set2)
-		{
-			if (i + count > s.Length)
-			{
-				return false;
-			}
-			for (int j = i; j < i + count; j++)
-			{
-				if (set(s[j]) != set1 && set(s[j]) != set2)
-				{
-					return false;
-				}
-			}
-			return true;
-		}
-
 		/// <summary>
-		/// The general-purpose field (ISO/IEC 24723): numeric, alphanumeric and ISO 646 modes,
-		/// with the standard's latches between them.
+		/// The general-purpose field: the same numeric, alphanumeric and ISO 646 modes as RSS
+		/// Expanded's, so its encoder serves; a lone last digit waits for the free bits.
 		/// </summary>
 		private void encodeGeneral(string s)
 		{
-			int mode = numeric ? NUMERIC : ALPHANUMERIC;
-			int i = 0;
-			while (i < s.Length)
+			int mode = numeric ? RSSExpanded.NUMERIC : RSSExpanded.ALPHA;
+			char last = RSSExpanded.generalField(s, field, ref mode);
+			if (last != '\0')
 			{
-				int needed = set(s[i]);
-				if (mode == NUMERIC)
-				{
-					if (i < s.Length - 1 && needed == NUMERIC && set(s[i + 1]) == NUMERIC)
-					{
-						// Two digits (FNC1 counts as 10) in 7 bits.
-						append(11 * digit(s[i]) + digit(s[i + 1]) + 8, 7);
-						i += 2;
-					}
-					else if (i == s.Length - 1 && needed == NUMERIC)
-					{
-						lastDigit = digit(s[i]);
-						i++;
-					}
-					else
-					{
-						// Latch to alphanumeric.
-						field.Append("0000");
-						mode = ALPHANUMERIC;
-					}
-				}
-				else if (s[i] == FNC1)
-				{
-					// FNC1, which latches back to numeric.
-					field.Append("01111");
-					mode = NUMERIC;
-					i++;
-				}
-				else if (mode == ALPHANUMERIC)
-				{
-					// Latch to numeric before 6 digits, or before the last 4 or 5 when only digits are left.
-					bool digitsToEnd = i + 5 >= s.Length && next(s, i, s.Length - i, NUMERIC, NUMERIC) && s.Length - i >= 4;
-					if (needed == ISO646)
-					{
-						field.Append("00100");
-						mode = ISO646;
-					}
-					else if (next(s, i, 6, NUMERIC, NUMERIC) || digitsToEnd)
-					{
-						field.Append("000");
-						mode = NUMERIC;
-					}
-					else if (needed == NUMERIC)
-					{
-						append(s[i] - '0' + 5, 5);
-						i++;
-					}
-					else if (s[i] >= 'A' && s[i] <= 'Z')
-					{
-						append(s[i] - 'A' + 32, 6);
-						i++;
-					}
-					else
-					{
-						append(ALPHA_PUNCTUATION.IndexOf(s[i]) + 58, 6);
-						i++;
-					}
-				}
-				else
-				{
-					// Leave ISO 646 when none of the next 10 characters needs it: for numeric before
-					// 4 digits, for alphanumeric before 5 characters it holds.
-					bool noIso = true;
-					for (int j = i; j < s.Length && j < i + 10; j++)
-					{
-						noIso &= set(s[j]) != ISO646;
-					}
-					if (noIso && next(s, i, 4, NUMERIC, NUMERIC))
-					{
-						field.Append("000");
-						mode = NUMERIC;
-					}
-					else if (noIso && next(s, i, 5, ALPHANUMERIC, NUMERIC))
-					{
-						field.Append("00100");
-						mode = ALPHANUMERIC;
-					}
-					else if (needed == NUMERIC)
-					{
-						append(s[i] - '0' + 5, 5);
-						i++;
-					}
-					else if (s[i] >= 'A' && s[i] <= 'Z')
-					{
-						append(s[i] - 'A' + 64, 7);
-						i++;
-					}
-					else if (s[i] >= 'a' && s[i] <= 'z')
-					{
-						append(s[i] - 'a' + 90, 7);
-						i++;
-					}
-					else
-					{
-						append(ISO_PUNCTUATION.IndexOf(s[i]) + 232, 8);
-						i++;
-					}
-				}
+				lastDigit = digit(last);
 			}
-			numeric = mode == NUMERIC;
+			numeric = mode == RSSExpanded.NUMERIC;
 		}
 
 		/// <summary>A digit's value in numeric mode, 10 for FNC1.</summary>

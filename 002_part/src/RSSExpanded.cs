@@ -39,8 +39,8 @@ namespace SELTANIA.RSS
 		private const int SEGMENTS = 4;
 
 		// The encodation modes of the general-purpose field, and the kinds of character
-		private const int NUMERIC = 0;
-		private const int ALPHA = 1;
+		internal const int NUMERIC = 0;
+		internal const int ALPHA = 1;
 		private const int ISO646 = 2;
 
 		/// <summary>
@@ -380,7 +380,7 @@ namespace SELTANIA.RSS
 		/// latching between them by the standard's rules. Returns a last digit left over in
 		/// numeric mode (for the caller to encode), else '\0'.
 		/// </summary>
-		private static char generalField(string s, StringBuilder bits, ref int mode)
+		internal static char generalField(string s, StringBuilder bits, ref int mode)
 		{
 			int i = 0;
 			while (i < s.Length)
