@@ -691,6 +691,7 @@ Public Class Rbarcode1D
                 point1 = New PointF(paintedPosition + i, barTop)
                 point2 = New PointF(paintedPosition + i, barTop + paintedBarHeight - 1 + paintedExtraHeight)
                 g.DrawLine(barPen, point1, point2)
+                barPen.Dispose()
             Next
         End If
         paintedPosition = paintedPosition + size1
@@ -757,12 +758,14 @@ L1:
                 point1 = New PointF(paintedPosition, barTop + (tallBar - shortBar))
                 point2 = New PointF(paintedPosition + paintedNarrow - 1, barTop + tallBar - 1)
                 g.DrawLine(pen1, point1, point2)
+                pen1.Dispose()
             End If
             If (t = "1") Then
                 pen2 = New Pen(iBarForeColor, 1)
                 point3 = New PointF(paintedPosition, barTop)
                 point4 = New PointF(paintedPosition + paintedNarrow - 1, barTop + tallBar - 1)
                 g.DrawLine(pen2, point3, point4)
+                pen2.Dispose()
             End If
             paintedPosition = paintedPosition + paintedNarrow
             paintedPosition = paintedPosition + paintedWide
@@ -963,10 +966,10 @@ L1:
             L = -1
             If (i <= 5) Then
                 L = Codabar_getPos(UPCA_left, UPCA_left_size, newChar)
-                paint_text(g, "wbwb", UPCA_left(L * 2 + 1))
+                If L > -1 Then paint_text(g, "wbwb", UPCA_left(L * 2 + 1))
             Else
                 L = Codabar_getPos(UPCA_right, UPCA_right_size, newChar)
-                paint_text(g, "bwbw", UPCA_right(L * 2 + 1))
+                If L > -1 Then paint_text(g, "bwbw", UPCA_right(L * 2 + 1))
             End If
 
             If (i = 5) Then
@@ -1016,7 +1019,7 @@ L1:
             ' parity row.
             nPosOCRB = EAN13_parity(CInt(Val(substr(iCode, 0, 1))))
             L = Codabar_getPos(EAN_leftA, EAN_leftA_size, "" + substr(iCode, 1, 1))
-            paint_text(g, "wbwb", EAN_leftA(L * 2 + 1))
+            If L > -1 Then paint_text(g, "wbwb", EAN_leftA(L * 2 + 1))
             For i = 2 To 11
                 newChar = "" & substr(iCode, i, 1)
                 L = -1
@@ -1026,10 +1029,10 @@ L1:
                     ' cover indices 2 to 6 only.
                     If (substr(nPosOCRB, i - 2, 1) = "B") Then oarray = EAN_leftB
                     L = Codabar_getPos(oarray, EAN_leftB_size, newChar)
-                    paint_text(g, "wbwb", oarray(L * 2 + 1))
+                    If L > -1 Then paint_text(g, "wbwb", oarray(L * 2 + 1))
                 Else
                     L = Codabar_getPos(EAN_right, EAN_right_size, newChar)
-                    paint_text(g, "bwbw", EAN_right(L * 2 + 1))
+                    If L > -1 Then paint_text(g, "bwbw", EAN_right(L * 2 + 1))
                 End If
 
                 ' The centre guard follows index 6. The start and end of each half are
@@ -1041,7 +1044,7 @@ L1:
                 End If
             Next i
             L = Codabar_getPos(EAN_right, EAN_right_size, "" + substr(iCode, 12, 1))
-            paint_text(g, "bwbw", EAN_right(L * 2 + 1))
+            If L > -1 Then paint_text(g, "bwbw", EAN_right(L * 2 + 1))
             paintedRightEnd = paintedPosition
             paint_guard(g, "bwb", "nnn", 0)
             paintedEndPosition = paintedPosition
@@ -1458,10 +1461,10 @@ L1:
                 L = -1
                 If (i <= 3) Then
                     L = Codabar_getPos(EAN_leftA, EAN_leftA_size, newChar)
-                    paint_text(g, "wbwb", EAN_leftA(L * 2 + 1))
+                    If L > -1 Then paint_text(g, "wbwb", EAN_leftA(L * 2 + 1))
                 Else
                     L = Codabar_getPos(EAN_right, EAN_right_size, newChar)
-                    paint_text(g, "bwbw", EAN_right(L * 2 + 1))
+                    If L > -1 Then paint_text(g, "bwbw", EAN_right(L * 2 + 1))
                 End If
                 If (i = 3) Then
                     paintedLeftEnd = paintedPosition
@@ -1535,7 +1538,7 @@ L1:
                     oarray = UPCE_even
                 End If
                 L = Codabar_getPos(oarray, UPCE_even_size, newChar)
-                paint_text(g, "wbwb", oarray(L * 2 + 1))
+                If L > -1 Then paint_text(g, "wbwb", oarray(L * 2 + 1))
             Next i
             paintedRightEnd = paintedPosition
             ' UPC-E has no centre guard. Its end guard has six elements, starting with a
@@ -1588,14 +1591,14 @@ L1:
                 oarray = UPCE_even
             End If
             L = Codabar_getPos(oarray, UPCE_even_size, CStr(substr(chars, 0, 1)))
-            paint_guard(g, "wbwb", oarray(L * 2 + 1), paintedSupOffset)
+            If L > -1 Then paint_guard(g, "wbwb", oarray(L * 2 + 1), paintedSupOffset)
             paint_guard(g, "wb", "11", paintedSupOffset)
             oarray = UPCE_odd
             If substr(parity, 1, 1) = "E" Then
                 oarray = UPCE_even
             End If
             L = Codabar_getPos(oarray, UPCE_even_size, CStr(substr(chars, 1, 1)))
-            paint_guard(g, "wbwb", oarray(L * 2 + 1), paintedSupOffset)
+            If L > -1 Then paint_guard(g, "wbwb", oarray(L * 2 + 1), paintedSupOffset)
             paintedSupEnd = paintedPosition
         End If
     End Sub
@@ -1646,7 +1649,7 @@ L1:
                     oarray = UPCE_even
                 End If
                 L = Codabar_getPos(oarray, UPCE_even_size, CStr(substr(chars, j, 1)))
-                paint_guard(g, "wbwb", oarray(L * 2 + 1), paintedSupOffset)
+                If L > -1 Then paint_guard(g, "wbwb", oarray(L * 2 + 1), paintedSupOffset)
                 ' A two-element separator goes between digits, never after the last one.
                 If j < 4 Then
                     paint_guard(g, "wb", "11", paintedSupOffset)
@@ -1868,7 +1871,7 @@ L1:
     ''' <summary>
     ''' Each input character is replaced by the one or two Code 39 characters its map entry
     ''' gives. The check is computed over those characters, not over the input. Characters with
-    ''' codes above 128 are dropped.
+    ''' codes of 128 and above are dropped.
     ''' </summary>
     Private Sub paint_code39ext(ByVal g As Graphics)
         Dim asciiValue As Integer
@@ -1887,7 +1890,7 @@ L1:
         lastIndex = Len(iCode) - 1
         For i = 0 To lastIndex
             asciiValue = Asc(substr(iCode, i, 1))
-            If asciiValue <= 128 Then
+            If asciiValue < 128 Then
                 extChars = code39ext_map(asciiValue)
                 lastChar = Len(extChars) - 1
                 For j = 0 To lastChar
@@ -1989,7 +1992,7 @@ L1:
         lastIndex = Len(iCode) - 1
         For i = 0 To lastIndex
             asciiValue = Asc(substr(iCode, i, 1))
-            If asciiValue <= 128 Then
+            If asciiValue < 128 Then
                 extChars = code93ext_map(asciiValue)
                 If Len(extChars) = 3 Then
                     newChar = substr(extChars, 0, 1) + substr(extChars, 1, 1)
@@ -2009,7 +2012,7 @@ L1:
         iSum = 0
         For i = Len(iCode) - 1 To 0 Step -1
             asciiValue = Asc(substr(iCode, i, 1))
-            If asciiValue <= 128 Then
+            If asciiValue < 128 Then
                 extChars = code93ext_map(asciiValue)
                 If Len(extChars) = 3 Then
                     newChar = substr(extChars, 0, 1) + substr(extChars, 1, 1)
@@ -2045,7 +2048,7 @@ L1:
         iSum = check1
         For i = Len(iCode) - 1 To 0 Step -1
             asciiValue = Asc(substr(iCode, i, 1))
-            If asciiValue <= 128 Then
+            If asciiValue < 128 Then
                 extChars = code93ext_map(asciiValue)
                 If Len(extChars) = 3 Then
                     newChar = substr(extChars, 0, 1) + substr(extChars, 1, 1)
@@ -2178,7 +2181,7 @@ L1:
 
         If Me.BarType = tbarType.CODE128 Then 'Code128
             If (iBarCheckCharacter) Then finalchars = finalchars + 1
-            If iBarCode128Set = tCode128Type.code128C Then
+            If iBarCode128Set <> tCode128Type.code128C Then
                 paintedPositionX = ((11 * finalchars) + 35) * iBarXsize
             Else
                 paintedPositionX = (((11 * 0.5) * finalchars) + 35) * iBarXsize
@@ -2243,7 +2246,7 @@ L1:
             lastIndex = Len(iCode) - 1
             For position1 = 0 To lastIndex
                 asciiValue = Asc(substr(iCode, position1, 1))
-                If asciiValue <= 128 Then
+                If asciiValue < 128 Then
                     newChar = code39ext_map(asciiValue)
                     finalchars = finalchars + Len(newChar)
                 End If
@@ -2257,7 +2260,7 @@ L1:
             lastIndex = Len(iCode) - 1
             For position1 = 0 To lastIndex
                 asciiValue = Asc(substr(iCode, position1, 1))
-                If asciiValue <= 128 Then
+                If asciiValue < 128 Then
                     newChar = code39ext_map(asciiValue)
                     If Len(newChar) = 1 Then
                         finalchars = finalchars + 1
@@ -2396,7 +2399,8 @@ L1:
                 If iOffset < 0 Then iOffset = 0
                 textLocation = New PointF(iBarleftMargin + iOffset, iBarPostnetHeightTallBar + m + 1 + iBartopMargin)
                 g.DrawString(BarcodeChecksum_Digits, iBarFont, bgBrush, textLocation)
-                paintedPositionY = CInt(Me.BarHeight + m + 1 + iBartopMargin)
+                paintedPositionY = CInt(textLocation.Y + m)
+                bgBrush.Dispose()
                 Exit Sub
             End If
 
@@ -2425,6 +2429,7 @@ L1:
                 g.DrawString(CStr(substr(BarcodeChecksum_Digits, 7, 6)), iBarFont, bgBrush, textLocation)
 
                 paintedPositionY = CInt(paintedBarHeight + m + 1 + iBartopMargin)
+                bgBrush.Dispose()
                 Exit Sub
             End If
 
@@ -2458,6 +2463,7 @@ L1:
 
                 paintedPositionY = CInt(paintedBarHeight + m + 1 + iBartopMargin)
 
+                bgBrush.Dispose()
                 Exit Sub
             End If
 
@@ -2485,6 +2491,7 @@ L1:
                 paintedPositionY = CInt(paintedBarHeight + m + 1 + iBartopMargin)
 
 
+                bgBrush.Dispose()
                 Exit Sub
             End If
 
@@ -2506,6 +2513,7 @@ L1:
                 g.DrawString(BarcodeChecksum_Digits, iBarFont, bgBrush, textLocation)
 
                 paintedPositionY = CInt(paintedBarHeight + m + 1 + iBartopMargin)
+                bgBrush.Dispose()
                 Exit Sub
             End If
 
@@ -2532,6 +2540,7 @@ L1:
         End If
 
 
+        bgBrush.Dispose()
     End Sub
 
 

@@ -86,7 +86,8 @@ Public Class Rbarcode1DTests
 
     ' Symbols that the slips drew wrong: the Code 93 table (Y and the $ shift), the Code 39
     ' Extended map index, the Code 93 Extended check weights of a shift (C, then K), FNC1 drawn
-    ' twice, the switch to set A and the Code 128 table entries.
+    ' twice, the switch to set A, the Code 128 table entries, and the ANSI code 128 past the
+    ' end of the Extended maps, which is dropped.
     <Theory>
     <InlineData(tbarType.CODE93, "XYZ", BarcodeFormat.CODE_93, "XYZ")>
     <InlineData(tbarType.CODE93EXT, "A" & ChrW(1) & "B", BarcodeFormat.CODE_93, "A" & ChrW(1) & "B")>
@@ -96,8 +97,21 @@ Public Class Rbarcode1DTests
     <InlineData(tbarType.EAN128, "ABC", BarcodeFormat.CODE_128, "]C1ABC")>
     <InlineData(tbarType.EAN128, "A" & ChrW(9) & "1234", BarcodeFormat.CODE_128, "]C1A" & ChrW(9) & "1234")>
     <InlineData(tbarType.CODE128, "A""B\C|D", BarcodeFormat.CODE_128, "A""B\C|D")>
+    <InlineData(tbarType.BAR39EXT, "A" & ChrW(8364) & "B", BarcodeFormat.CODE_39, "AB")>
+    <InlineData(tbarType.CODE93EXT, "A" & ChrW(8364) & "B", BarcodeFormat.CODE_93, "AB")>
     Public Sub MendedSlips(ByVal type As tbarType, ByVal code As String, ByVal format As BarcodeFormat, ByVal expected As String)
         Assert.Equal(expected, Decode(Save(Control(type, code)), format))
+    End Sub
+
+    ' A character that is not a digit is skipped instead of read at index -1 of the tables, so
+    ' saving succeeds.
+    <Theory>
+    <InlineData(tbarType.UPCA, "0360002914X")>
+    <InlineData(tbarType.EAN13, "40063813339X")>
+    <InlineData(tbarType.EAN8, "963850X")>
+    <InlineData(tbarType.UPCE, "1421000052X")>
+    Public Sub SkipsNonDigits(ByVal type As tbarType, ByVal code As String)
+        Save(Control(type, code))
     End Sub
 
     ' Set A's quote, backslash and control characters are entries of their own.
