@@ -346,6 +346,8 @@ namespace SELTANIA.RMaxicode
 			bc.getMaxicode().setAutoResize(true);
             // Draw the Bitmap to the printer graphics (in order to scale)
             graphics.DrawImage(bitmap, new Rectangle(0, 0, destWidth, destHeight));
+			bmpGraphics.Dispose();
+			bitmap.Dispose();
 			
 		}
 		
