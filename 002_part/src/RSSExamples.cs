@@ -179,6 +179,7 @@ public class RSSExamples : System.Windows.Forms.Form
 		if (bc != null) 
 		{
 			panel1.Controls.Remove(bc);
+			bc.Dispose();
 		}
 
 		switch(index)
