@@ -493,17 +493,17 @@ Public Class Rbarcode1D
     ''' <summary>
     ''' The pattern tables are flat arrays of pairs: the character at 2·i and its pattern at
     ''' 2·i+1. This searches the even slots only and returns the pair index i, or -1 if the
-    ''' character is absent. size2 is the number of pairs, not the array length. For the digit
+    ''' character is absent. pairCount is the number of pairs, not the array length. For the digit
     ''' tables the pair index equals the digit value, and the checksum code relies on that.
     ''' </summary>
-    Private Function Codabar_getPos(ByVal vchars() As String, ByVal size2 As Integer, ByVal charx As String) As Object
+    Private Function getPairPos(ByVal pairs() As String, ByVal pairCount As Integer, ByVal key As String) As Object
         Dim i As Integer
 
-        Codabar_getPos = -1
+        getPairPos = -1
 
-        For i = 0 To size2 - 1
-            If vchars(i * 2) = charx Then
-                Codabar_getPos = i
+        For i = 0 To pairCount - 1
+            If pairs(i * 2) = key Then
+                getPairPos = i
                 Exit Function
             End If
 
@@ -515,13 +515,13 @@ Public Class Rbarcode1D
     ''' This searches a flat list with one entry per value, as in the Code 128 lists, so the
     ''' index returned is the symbol value. Returns -1 when the string is absent.
     ''' </summary>
-    Private Function getPos(ByVal es() As String, ByVal len1 As Integer, ByVal str1 As String) As Integer
+    Private Function getPos(ByVal values() As String, ByVal count As Integer, ByVal key As String) As Integer
 
         Dim i As Integer
 
         getPos = -1
-        For i = 0 To len1 - 1
-            If es(i) = str1 Then
+        For i = 0 To count - 1
+            If values(i) = key Then
                 getPos = i
                 Exit Function
             End If
@@ -532,19 +532,19 @@ Public Class Rbarcode1D
     ''' <summary>
     ''' Returns the index of the first character below a space at or after pos. If there is
     ''' none, it returns 9999, which works as a "never" value when compared with
-    ''' code128instringquotesmall.
+    ''' findNextLowercase.
     ''' </summary>
-    Private Function efindNextChar(ByVal s As String, ByVal pos As Integer) As Integer
+    Private Function findNextControlChar(ByVal s As String, ByVal pos As Integer) As Integer
         Dim i As Integer
 
         For i = pos To Len(s) - 1
             If Me.substr(s, i, 1) < " " Then
 
-                efindNextChar = i
+                findNextControlChar = i
                 Exit Function
             End If
         Next i
-        efindNextChar = 9999
+        findNextControlChar = 9999
 
     End Function
 
@@ -553,7 +553,7 @@ Public Class Rbarcode1D
     ''' It assumes every character is a digit. Example "03600029145": odd places from the right
     ''' sum to 14 and even places to 16. 14×3+16 = 58, so the check digit is 10−8 = 2.
     ''' </summary>
-    Private Function cga_generate(ByVal s As String) As String
+    Private Function eanCheckDigit(ByVal s As String) As String
         Dim i, j As Integer
         Dim odd As Boolean
         Dim s1 As Integer
@@ -575,7 +575,7 @@ Public Class Rbarcode1D
         s2 = s1 * 3 + s2
         j = s2 Mod 10
         If (j <> 0) Then j = 10 - j
-        cga_generate = "" & j
+        eanCheckDigit = "" & j
     End Function
     Public Sub InitializeComponents()
         Me.Size = New System.Drawing.Size(200, 200)
@@ -793,7 +793,7 @@ L1:
 
         For i = Len(iCode) - 1 To 0 Step -1
             newChar = "" & substr(iCode, i, 1)
-            checksum = checksum + Codabar_getPos(postnet_pattern, postnet_pattern_size, newChar)
+            checksum = checksum + getPairPos(postnet_pattern, postnet_pattern_size, newChar)
         Next
         lchecksum = checksum Mod 10
         If (lchecksum <> 0) Then lchecksum = 10 - lchecksum
@@ -802,7 +802,7 @@ L1:
         End If
         For i = 0 To Len(chars) - 1
             newChar = "" & substr(chars, i, 1)
-            position1 = Codabar_getPos(postnet_pattern, postnet_pattern_size, newChar)
+            position1 = getPairPos(postnet_pattern, postnet_pattern_size, newChar)
             paint_postnet_bars(g, postnet_pattern(position1 * 2 + 1), paintedPositionY)
         Next
         paint_postnet_bars(g, "1", paintedPositionY)
@@ -833,7 +833,7 @@ L1:
         chars = iCode
 
 
-        paint_text(g, "bwbw", "nnnn")
+        paint_pattern(g, "bwbw", "nnnn")
         ' A leading "0" makes the count even. With a check digit that is needed when the code
         ' length is even, and without one when it is odd. Example: "1234" with check becomes
         ' "01234" and then "012348".
@@ -849,9 +849,9 @@ L1:
         For i = Len(chars) - 1 To 0 Step -1
             ichar1 = "" & substr(chars, i, 1)
             If (odd) Then
-                s1 = s1 + Codabar_getPos(interleaved25, interleaved25_size, ichar1)
+                s1 = s1 + getPairPos(interleaved25, interleaved25_size, ichar1)
             Else
-                s2 = s2 + Codabar_getPos(interleaved25, interleaved25_size, ichar1)
+                s2 = s2 + getPairPos(interleaved25, interleaved25_size, ichar1)
             End If
             odd = Not odd
 
@@ -868,15 +868,15 @@ L1:
         For i = 0 To Len(chars) - 1 Step 2
             ichar1 = "" & substr(chars, i, 1)
             ichar2 = "" & substr(chars, i + 1, 1)
-            position1 = Codabar_getPos(interleaved25, interleaved25_size, ichar1)
-            position2 = Codabar_getPos(interleaved25, interleaved25_size, ichar2)
+            position1 = getPairPos(interleaved25, interleaved25_size, ichar1)
+            position2 = getPairPos(interleaved25, interleaved25_size, ichar2)
             For k = 0 To 4
-                paint_text(g, "b", "" & substr(interleaved25(position1 * 2 + 1), k, 1))
-                paint_text(g, "w", "" & substr(interleaved25(position2 * 2 + 1), k, 1))
+                paint_pattern(g, "b", "" & substr(interleaved25(position1 * 2 + 1), k, 1))
+                paint_pattern(g, "w", "" & substr(interleaved25(position2 * 2 + 1), k, 1))
             Next
 
         Next
-        paint_text(g, "bwb", "wnn")
+        paint_pattern(g, "bwb", "wnn")
         BarcodeChecksum_Digits = chars
     End Sub
 
@@ -900,7 +900,7 @@ L1:
         chars = iCode
 
 
-        paint_text(g, "bwbwbw", "wwwwnw")
+        paint_pattern(g, "bwbwbw", "wwwwnw")
         Dim s1 As Integer = 0
         Dim s2 As Integer = 0
         odd = True
@@ -911,9 +911,9 @@ L1:
             If (odd) Then
                 ' Asc of the pair index turns its first digit character into a code, and
                 ' subtracting 48 gives back the digit value for 0–9.
-                s1 = s1 + Asc(Codabar_getPos(interleaved25, interleaved25_size, ichar1)) - 48
+                s1 = s1 + Asc(getPairPos(interleaved25, interleaved25_size, ichar1)) - 48
             Else
-                s2 = s2 + Asc(Codabar_getPos(interleaved25, interleaved25_size, ichar1)) - 48
+                s2 = s2 + Asc(getPairPos(interleaved25, interleaved25_size, ichar1)) - 48
             End If
             odd = Not odd
 
@@ -930,18 +930,18 @@ L1:
         lastIndex = Len(chars) - 1
         For i = 0 To lastIndex
             ichar1 = "" & substr(chars, i, 1)
-            position1 = Codabar_getPos(interleaved25, interleaved25_size, ichar1)
+            position1 = getPairPos(interleaved25, interleaved25_size, ichar1)
             If (position1 >= 0) Then
                 patternLength = Len(interleaved25(position1 * 2 + 1)) - 1
                 For j = 0 To patternLength
-                    paint_text(g, "b", "" & substr(interleaved25(position1 * 2 + 1), j, 1))
-                    paint_text(g, "w", "w")
+                    paint_pattern(g, "b", "" & substr(interleaved25(position1 * 2 + 1), j, 1))
+                    paint_pattern(g, "w", "w")
 
                 Next
             End If
         Next
 
-        paint_text(g, "bwbwb", "wwnww")
+        paint_pattern(g, "bwbwb", "wwnww")
     End Sub
 
 
@@ -957,7 +957,7 @@ L1:
         If Len(iCode) = 11 And iBarCheckCharacter Then
             ' This appends the check digit to iCode itself, so after the first paint the Code
             ' property returns 12 digits and the check is not added again.
-            iCode &= cga_generate(iCode)
+            iCode &= eanCheckDigit(iCode)
         End If
         paint_guard(g, "bwb", "nnn", 0)
         paintedLeftStart = paintedPosition
@@ -965,11 +965,11 @@ L1:
             newChar = "" & substr(iCode, i, 1)
             L = -1
             If (i <= 5) Then
-                L = Codabar_getPos(UPCA_left, UPCA_left_size, newChar)
-                If L > -1 Then paint_text(g, "wbwb", UPCA_left(L * 2 + 1))
+                L = getPairPos(UPCA_left, UPCA_left_size, newChar)
+                If L > -1 Then paint_pattern(g, "wbwb", UPCA_left(L * 2 + 1))
             Else
-                L = Codabar_getPos(UPCA_right, UPCA_right_size, newChar)
-                If L > -1 Then paint_text(g, "bwbw", UPCA_right(L * 2 + 1))
+                L = getPairPos(UPCA_right, UPCA_right_size, newChar)
+                If L > -1 Then paint_pattern(g, "bwbw", UPCA_right(L * 2 + 1))
             End If
 
             If (i = 5) Then
@@ -1008,7 +1008,7 @@ L1:
         checksum = 0
 
         If Len(iCode) = 12 And iBarCheckCharacter Then
-            iCode &= cga_generate(iCode)
+            iCode &= eanCheckDigit(iCode)
         End If
         If (Len(iCode) < 13) Then
 
@@ -1018,8 +1018,8 @@ L1:
             ' Val of a non-digit gives 0, so a bad first character falls back to the all-A
             ' parity row.
             nPosOCRB = EAN13_parity(CInt(Val(substr(iCode, 0, 1))))
-            L = Codabar_getPos(EAN_leftA, EAN_leftA_size, "" + substr(iCode, 1, 1))
-            If L > -1 Then paint_text(g, "wbwb", EAN_leftA(L * 2 + 1))
+            L = getPairPos(EAN_leftA, EAN_leftA_size, "" + substr(iCode, 1, 1))
+            If L > -1 Then paint_pattern(g, "wbwb", EAN_leftA(L * 2 + 1))
             For i = 2 To 11
                 newChar = "" & substr(iCode, i, 1)
                 L = -1
@@ -1028,11 +1028,11 @@ L1:
                     ' Index i uses parity letter i−2, because the five-letter parity strings
                     ' cover indices 2 to 6 only.
                     If (substr(nPosOCRB, i - 2, 1) = "B") Then oarray = EAN_leftB
-                    L = Codabar_getPos(oarray, EAN_leftB_size, newChar)
-                    If L > -1 Then paint_text(g, "wbwb", oarray(L * 2 + 1))
+                    L = getPairPos(oarray, EAN_leftB_size, newChar)
+                    If L > -1 Then paint_pattern(g, "wbwb", oarray(L * 2 + 1))
                 Else
-                    L = Codabar_getPos(EAN_right, EAN_right_size, newChar)
-                    If L > -1 Then paint_text(g, "bwbw", EAN_right(L * 2 + 1))
+                    L = getPairPos(EAN_right, EAN_right_size, newChar)
+                    If L > -1 Then paint_pattern(g, "bwbw", EAN_right(L * 2 + 1))
                 End If
 
                 ' The centre guard follows index 6. The start and end of each half are
@@ -1043,8 +1043,8 @@ L1:
                     paintedRightStart = paintedPosition
                 End If
             Next i
-            L = Codabar_getPos(EAN_right, EAN_right_size, "" + substr(iCode, 12, 1))
-            If L > -1 Then paint_text(g, "bwbw", EAN_right(L * 2 + 1))
+            L = getPairPos(EAN_right, EAN_right_size, "" + substr(iCode, 12, 1))
+            If L > -1 Then paint_pattern(g, "bwbw", EAN_right(L * 2 + 1))
             paintedRightEnd = paintedPosition
             paint_guard(g, "bwb", "nnn", 0)
             paintedEndPosition = paintedPosition
@@ -1061,7 +1061,7 @@ L1:
     ''' This paints Code 128 in the single set chosen by BarCode128Set, with no switching.
     ''' Characters not found in that set are skipped silently and add nothing to the checksum.
     ''' </summary>
-    Private Sub ipaint_code128UCC(ByVal g As Graphics)
+    Private Sub ipaint_code128(ByVal g As Graphics)
         Dim newChar As String
         Dim lchecksum As Integer
         Dim i As Integer
@@ -1089,13 +1089,13 @@ L1:
         End If
 
         If (iBarCode128Set = tCode128Type.code128B) Then
-            paint_text(g, "bwbwbw", "211214")
+            paint_pattern(g, "bwbwbw", "211214")
         End If
         If (iBarCode128Set = tCode128Type.code128C) Then
-            paint_text(g, "bwbwbw", "211232")
+            paint_pattern(g, "bwbwbw", "211232")
         End If
         If Not (iBarCode128Set = tCode128Type.code128B) And Not (iBarCode128Set = tCode128Type.code128C) Then
-            paint_text(g, "bwbwbw", "211412")
+            paint_pattern(g, "bwbwbw", "211412")
         End If
 
         checksum2 = 1
@@ -1116,13 +1116,13 @@ L1:
                     L = getPos(code128subsetC, code128subsetC_size, "_100")
                     iSum4 = iSum4 + L * checksum2
                     checksum2 = checksum2 + 1
-                    paint_text(g, "bwbwbw", code128_pattern(L))
+                    paint_pattern(g, "bwbwbw", code128_pattern(L))
                     chars = "" & Val(chars) + 16
                 End If
                 L = getPos(code128subsetC, code128subsetC_size, chars)
 
                 If (L >= 0) Then
-                    paint_text(g, "bwbwbw", code128_pattern(L))
+                    paint_pattern(g, "bwbwbw", code128_pattern(L))
                     iSum4 = iSum4 + L * checksum2
                 End If
             Else
@@ -1132,7 +1132,7 @@ L1:
                 End If
                 L = getPos(oarray, temp, newChar)
                 If (L >= 0) Then
-                    paint_text(g, "bwbwbw", code128_pattern(L))
+                    paint_pattern(g, "bwbwbw", code128_pattern(L))
                     iSum4 = iSum4 + L * checksum2
                 End If
 
@@ -1145,27 +1145,27 @@ L1:
             ' The check value is the weighted sum mod 103. It indexes code128_pattern
             ' directly, because pattern index equals symbol value.
             lchecksum = iSum4 Mod 103
-            paint_text(g, "bwbwbw", code128_pattern(lchecksum))
+            paint_pattern(g, "bwbwbw", code128_pattern(lchecksum))
         End If
 
         ' The stop pattern has seven elements and ends on a bar.
-        paint_text(g, "bwbwbwb", "2331112")
+        paint_pattern(g, "bwbwbwb", "2331112")
     End Sub
     ''' <summary>
     ''' Returns the index of the first lowercase ASCII letter at or after pos, or 9999 if there
     ''' is none.
     ''' </summary>
-    Private Function code128instringquotesmall(ByVal s As String, ByVal pos As Integer) As Integer
+    Private Function findNextLowercase(ByVal s As String, ByVal pos As Integer) As Integer
         Dim i As Integer
 
         For i = pos To Len(s) - 1
             If ((substr(s, i, 1) >= "a") And (substr(s, i, 1) <= "z")) Then
 
-                code128instringquotesmall = i
+                findNextLowercase = i
                 Exit Function
             End If
         Next i
-        code128instringquotesmall = 9999
+        findNextLowercase = 9999
 
     End Function
 
@@ -1175,14 +1175,14 @@ L1:
     ''' it does not. When neither kind of character occurs, both searches return 9999 and B is
     ''' chosen.
     ''' </summary>
-    Private Function Code128NextcodePos(ByVal s As String, ByVal pos1 As Integer) As tCode128Type
-        If (Len(s) >= pos1 + 4 AndAlso (iCodeCharacter(CStr(substr(s, pos1, 1))) And iCodeCharacter(CStr(substr(s, pos1 + 1, 1))) And iCodeCharacter(CStr(substr(s, pos1 + 2, 1))) And iCodeCharacter(CStr(substr(s, pos1 + 3, 1))))) Then
-            Code128NextcodePos = tCode128Type.code128C
+    Private Function code128NextSet(ByVal s As String, ByVal pos1 As Integer) As tCode128Type
+        If (Len(s) >= pos1 + 4 AndAlso (isDigit(CStr(substr(s, pos1, 1))) And isDigit(CStr(substr(s, pos1 + 1, 1))) And isDigit(CStr(substr(s, pos1 + 2, 1))) And isDigit(CStr(substr(s, pos1 + 3, 1))))) Then
+            code128NextSet = tCode128Type.code128C
         Else
-            If (efindNextChar(s, pos1) < code128instringquotesmall(s, pos1)) Then
-                Code128NextcodePos = tCode128Type.code128A
+            If (findNextControlChar(s, pos1) < findNextLowercase(s, pos1)) Then
+                code128NextSet = tCode128Type.code128A
             Else
-                Code128NextcodePos = tCode128Type.code128B
+                code128NextSet = tCode128Type.code128B
             End If
         End If
     End Function
@@ -1192,7 +1192,7 @@ L1:
     ''' tables, so those symbols can be placed in Code as one character each. Any other
     ''' character is returned unchanged.
     ''' </summary>
-    Private Function code128mercCharCode128(ByVal s As String) As String
+    Private Function code128SpecialToken(ByVal s As String) As String
         Dim c1 As String
         Dim c2 As String
         Dim c3 As String
@@ -1208,15 +1208,15 @@ L1:
         If (s = c5) Then s = "_100"
         If (s = c2) Then s = "_97"
         If (s = c3) Then s = "_96"
-        code128mercCharCode128 = s
+        code128SpecialToken = s
     End Function
 
     ''' <summary>
     ''' True only for one character from "0" to "9". An empty string is never a digit.
     ''' </summary>
-    Private Function iCodeCharacter(ByVal s As String) As Boolean
-        iCodeCharacter = False
-        If (s >= "0" And s <= "9") Then iCodeCharacter = True
+    Private Function isDigit(ByVal s As String) As Boolean
+        isDigit = False
+        If (s >= "0" And s <= "9") Then isDigit = True
     End Function
 
 
@@ -1258,13 +1258,13 @@ L1:
         End If
 
         If (iBarCode128Set = tCode128Type.code128B) Then
-            paint_text(g, "bwbwbw", "211214")
+            paint_pattern(g, "bwbwbw", "211214")
         End If
         If (iBarCode128Set = tCode128Type.code128C) Then
-            paint_text(g, "bwbwbw", "211232")
+            paint_pattern(g, "bwbwbw", "211232")
         End If
         If Not (iBarCode128Set = tCode128Type.code128B) And Not (iBarCode128Set = tCode128Type.code128C) Then
-            paint_text(g, "bwbwbw", "211412")
+            paint_pattern(g, "bwbwbw", "211412")
         End If
 
         actualSet = iBarCode128Set
@@ -1283,13 +1283,13 @@ L1:
             End If
             newChar = "" & substr(iCode, i, 1)
 
-            newChar = code128mercCharCode128(newChar)
+            newChar = code128SpecialToken(newChar)
 
             ' The value-102 symbol goes right after the start code, only once, and takes
             ' checksum weight 1.
             If (iSum = 105) Then
                 iSum4 = getPos(code128subsetC, code128subsetC_size, "_102")
-                paint_text(g, "bwbwbw", code128_pattern(iSum4))
+                paint_pattern(g, "bwbwbw", code128_pattern(iSum4))
                 iSum = iSum + iSum4 * iChecksum2
                 iChecksum2 = iChecksum2 + 1
             End If
@@ -1301,11 +1301,11 @@ L1:
                 ' A pair is packed only when both the current and the next character are
                 ' digits. The loop variable is then advanced an extra step, so For's own Next
                 ' skips the second digit.
-                If (i < Len(iCode) - 1 AndAlso (iCodeCharacter(newCharBuild) And iCodeCharacter(CStr(substr(iCode, i + 1, 1))))) Then
+                If (i < Len(iCode) - 1 AndAlso (isDigit(newCharBuild) And isDigit(CStr(substr(iCode, i + 1, 1))))) Then
                     newCharBuild = newCharBuild & substr(iCode, i + 1, 1)
                     iSum4 = getPos(code128subsetC, code128subsetC_size, newCharBuild)
                     If (iSum4 >= 0) Then
-                        paint_text(g, "bwbwbw", code128_pattern(iSum4))
+                        paint_pattern(g, "bwbwbw", code128_pattern(iSum4))
                         iSum = iSum + iSum4 * iChecksum2
                     End If
 
@@ -1313,18 +1313,18 @@ L1:
                     i = i + 1 'we use the pair of characters
                 End If
 
-                If (Not done And Not iCodeCharacter(newCharBuild)) Then
+                If (Not done And Not isDigit(newCharBuild)) Then
                     iSum4 = getPos(code128subsetC, code128subsetC_size, newChar)
                     If (iSum4 >= 0) Then
-                        paint_text(g, "bwbwbw", code128_pattern(iSum4))
+                        paint_pattern(g, "bwbwbw", code128_pattern(iSum4))
                         iSum = iSum + iSum4 * iChecksum2
                         done = True
                     End If
                 End If
                 ' Generate the B or A patterns
-                If (Not done And iCodeCharacter(newCharBuild)) Then
+                If (Not done And isDigit(newCharBuild)) Then
                     actualSet = tCode128Type.code128B
-                    If (i < Len(iCode) - 1 AndAlso efindNextChar(iCode, i + 1) < code128instringquotesmall(iCode, i + 1)) Then
+                    If (i < Len(iCode) - 1 AndAlso findNextControlChar(iCode, i + 1) < findNextLowercase(iCode, i + 1)) Then
                         actualSet = tCode128Type.code128A
                     End If
                     iSum4 = getPos(code128subsetC, code128subsetC_size, "_100")
@@ -1335,35 +1335,35 @@ L1:
                     End If
                     iSum = iSum + iSum4 * iChecksum2
                     iChecksum2 = iChecksum2 + 1
-                    paint_text(g, "bwbwbw", code128_pattern(iSum4))
+                    paint_pattern(g, "bwbwbw", code128_pattern(iSum4))
                     iSum4 = getPos(code128subsetB, code128subsetB_size, newChar)
                     If (iSum4 >= 0) Then
-                        paint_text(g, "bwbwbw", code128_pattern(iSum4))
+                        paint_pattern(g, "bwbwbw", code128_pattern(iSum4))
                         iSum = iSum + iSum4 * iChecksum2
 
                     End If
                     done = True
                 End If
                 ' Switch to the set of the next characters
-                If Not done And Not iCodeCharacter(newCharBuild) Then
+                If Not done And Not isDigit(newCharBuild) Then
                     ' For a non-digit in set C, the switch code is painted and i is stepped
                     ' back. The same character is then handled again in the new set on the
                     ' next pass.
-                    actualSet = Code128NextcodePos(iCode, i)
+                    actualSet = code128NextSet(iCode, i)
                     L = getPos(code128subsetC, code128subsetC_size, "_100")
                     If (actualSet = tCode128Type.code128A) Then
                         L = getPos(code128subsetC, code128subsetC_size, "_101")
                     End If
-                    paint_text(g, "bwbwbw", code128_pattern(L))
+                    paint_pattern(g, "bwbwbw", code128_pattern(L))
                     iSum = iSum + L * iChecksum2
                     i = i - 1
                 End If
-            ElseIf (Code128NextcodePos(iCode, i) = tCode128Type.code128C) Then
+            ElseIf (code128NextSet(iCode, i) = tCode128Type.code128C) Then
                 L = getPos(code128subsetB, code128subsetB_size, "_99")
                 If (actualSet = tCode128Type.code128A) Then
                     L = getPos(code128abc, code128abc_size, "_99")
                 End If
-                paint_text(g, "bwbwbw", code128_pattern(L))
+                paint_pattern(g, "bwbwbw", code128_pattern(L))
                 iSum = iSum + L * iChecksum2
                 actualSet = tCode128Type.code128C
                 i = i - 1
@@ -1383,13 +1383,13 @@ L1:
                 ' whether a control character or a lowercase letter comes first from here.
                 If ((actualSet = tCode128Type.code128A) And (iSum4 = -1)) AndAlso getPos(code128subsetB, code128subsetB_size, newChar) >= 0 Then
                     L = 0
-                    If (efindNextChar(iCode, i) < code128instringquotesmall(iCode, i)) Then
+                    If (findNextControlChar(iCode, i) < findNextLowercase(iCode, i)) Then
                         L = getPos(oarray, temp, "_98")
                     Else
                         L = getPos(oarray, temp, "_100")
                         actualSet = tCode128Type.code128B
                     End If
-                    paint_text(g, "bwbwbw", code128_pattern(L))
+                    paint_pattern(g, "bwbwbw", code128_pattern(L))
                     iSum = iSum + L * iChecksum2
                     iChecksum2 = iChecksum2 + 1
                     oarray = code128subsetB
@@ -1402,13 +1402,13 @@ L1:
                 ' above.
                 If ((actualSet = tCode128Type.code128B) And (iSum4 = -1)) AndAlso getPos(code128abc, code128abc_size, newChar) >= 0 Then
                     L = 0
-                    If (efindNextChar(iCode, i) > code128instringquotesmall(iCode, i)) Then
+                    If (findNextControlChar(iCode, i) > findNextLowercase(iCode, i)) Then
                         L = getPos(oarray, temp, "_98")
                     Else
                         L = getPos(oarray, temp, "_101")
                         actualSet = tCode128Type.code128A
                     End If
-                    paint_text(g, "bwbwbw", code128_pattern(L))
+                    paint_pattern(g, "bwbwbw", code128_pattern(L))
                     iSum = iSum + L * iChecksum2
                     iChecksum2 = iChecksum2 + 1
                     oarray = code128abc
@@ -1417,7 +1417,7 @@ L1:
                 iSum4 = getPos(oarray, temp, newChar)
 
                 If (iSum4 >= 0) Then
-                    paint_text(g, "bwbwbw", code128_pattern(iSum4))
+                    paint_pattern(g, "bwbwbw", code128_pattern(iSum4))
                     iSum = iSum + iSum4 * iChecksum2
                 End If
             End If
@@ -1434,10 +1434,10 @@ L1:
             ' each symbol, then takes mod 103. For example, set B "AB" gives 104 + 33×1 + 34×2
             ' = 205, and 205 mod 103 = 102.
             lchecksum = iSum Mod 103
-            paint_text(g, "bwbwbw", code128_pattern(lchecksum))
+            paint_pattern(g, "bwbwbw", code128_pattern(lchecksum))
 
         End If
-        paint_text(g, "bwbwbwb", "2331112")
+        paint_pattern(g, "bwbwbwb", "2331112")
     End Sub
 
     Private Sub paintEAN8(ByVal g As Graphics)
@@ -1449,7 +1449,7 @@ L1:
         checksum = 0
 
         If Len(iCode) = 7 And iBarCheckCharacter Then
-            iCode &= cga_generate(iCode)
+            iCode &= eanCheckDigit(iCode)
         End If
         If (Len(iCode) < 8) Then
 
@@ -1460,11 +1460,11 @@ L1:
                 newChar = "" & substr(iCode, i, 1)
                 L = -1
                 If (i <= 3) Then
-                    L = Codabar_getPos(EAN_leftA, EAN_leftA_size, newChar)
-                    If L > -1 Then paint_text(g, "wbwb", EAN_leftA(L * 2 + 1))
+                    L = getPairPos(EAN_leftA, EAN_leftA_size, newChar)
+                    If L > -1 Then paint_pattern(g, "wbwb", EAN_leftA(L * 2 + 1))
                 Else
-                    L = Codabar_getPos(EAN_right, EAN_right_size, newChar)
-                    If L > -1 Then paint_text(g, "bwbw", EAN_right(L * 2 + 1))
+                    L = getPairPos(EAN_right, EAN_right_size, newChar)
+                    If L > -1 Then paint_pattern(g, "bwbw", EAN_right(L * 2 + 1))
                 End If
                 If (i = 3) Then
                     paintedLeftEnd = paintedPosition
@@ -1501,7 +1501,7 @@ L1:
         chars = ""
 
         If Len(iCode) = 11 And iBarCheckCharacter Then
-            iCode &= cga_generate(iCode)
+            iCode &= eanCheckDigit(iCode)
         End If
         If (Len(iCode) < 12) Then
 
@@ -1537,8 +1537,8 @@ L1:
                 If substr(parity, i, 1) = "E" Then
                     oarray = UPCE_even
                 End If
-                L = Codabar_getPos(oarray, UPCE_even_size, newChar)
-                If L > -1 Then paint_text(g, "wbwb", oarray(L * 2 + 1))
+                L = getPairPos(oarray, UPCE_even_size, newChar)
+                If L > -1 Then paint_pattern(g, "wbwb", oarray(L * 2 + 1))
             Next i
             paintedRightEnd = paintedPosition
             ' UPC-E has no centre guard. Its end guard has six elements, starting with a
@@ -1590,14 +1590,14 @@ L1:
             If substr(parity, 0, 1) = "E" Then
                 oarray = UPCE_even
             End If
-            L = Codabar_getPos(oarray, UPCE_even_size, CStr(substr(chars, 0, 1)))
+            L = getPairPos(oarray, UPCE_even_size, CStr(substr(chars, 0, 1)))
             If L > -1 Then paint_guard(g, "wbwb", oarray(L * 2 + 1), paintedSupOffset)
             paint_guard(g, "wb", "11", paintedSupOffset)
             oarray = UPCE_odd
             If substr(parity, 1, 1) = "E" Then
                 oarray = UPCE_even
             End If
-            L = Codabar_getPos(oarray, UPCE_even_size, CStr(substr(chars, 1, 1)))
+            L = getPairPos(oarray, UPCE_even_size, CStr(substr(chars, 1, 1)))
             If L > -1 Then paint_guard(g, "wbwb", oarray(L * 2 + 1), paintedSupOffset)
             paintedSupEnd = paintedPosition
         End If
@@ -1648,7 +1648,7 @@ L1:
                 If substr(parity, j, 1) = "E" Then
                     oarray = UPCE_even
                 End If
-                L = Codabar_getPos(oarray, UPCE_even_size, CStr(substr(chars, j, 1)))
+                L = getPairPos(oarray, UPCE_even_size, CStr(substr(chars, j, 1)))
                 If L > -1 Then paint_guard(g, "wbwb", oarray(L * 2 + 1), paintedSupOffset)
                 ' A two-element separator goes between digits, never after the last one.
                 If j < 4 Then
@@ -1667,17 +1667,17 @@ L1:
         Dim lastIndex As Integer
 
         chars = iCode
-        paint_text(g, "bwbwbw", "wnnnnn")
+        paint_pattern(g, "bwbwbw", "wnnnnn")
         lastIndex = Len(chars) - 1
         For i = 0 To lastIndex
             newChar = CStr(substr(iCode, i, 1))
-            L = Codabar_getPos(interleaved25, interleaved25_size, newChar)
+            L = getPairPos(interleaved25, interleaved25_size, newChar)
             If L >= 0 Then
-                paint_text(g, "bwbwbw", interleaved25(L * 2 + 1) & "n")
+                paint_pattern(g, "bwbwbw", interleaved25(L * 2 + 1) & "n")
             End If
         Next i
 
-        paint_text(g, "bwbwbw", "wnnnnn")
+        paint_pattern(g, "bwbwbw", "wnnnnn")
     End Sub
 
     ''' <summary>
@@ -1692,17 +1692,17 @@ L1:
         Dim iSum As Integer = 0
         Dim lastIndex As Integer
 
-        paint_text(g, "bwbwbwbwb", code39(Codabar_getPos(code39, code39_size, "*") * 2 + 1))
+        paint_pattern(g, "bwbwbwbwb", code39(getPairPos(code39, code39_size, "*") * 2 + 1))
         spacing = iBarIsize * iBarXsize
         If spacing = 0 Then spacing = 1
         paintedPosition = paintedPosition + spacing
         lastIndex = Len(iCode) - 1
         For i = 0 To lastIndex
             newChar = CStr(substr(iCode, i, 1))
-            L = Codabar_getPos(code39, code39_size, newChar)
+            L = getPairPos(code39, code39_size, newChar)
             If L > -1 Then
                 iSum = iSum + L
-                paint_text(g, "bwbwbwbwb", code39(L * 2 + 1))
+                paint_pattern(g, "bwbwbwbwb", code39(L * 2 + 1))
                 paintedPosition = paintedPosition + spacing
             End If
         Next i
@@ -1710,11 +1710,11 @@ L1:
             ' The check is the sum of table positions mod 43. Example "CODE": 12+24+13+14 =
             ' 63, and 63 mod 43 = 20, which is "K".
             L = iSum Mod 43
-            paint_text(g, "bwbwbwbwb", code39(L * 2 + 1))
+            paint_pattern(g, "bwbwbwbwb", code39(L * 2 + 1))
             paintedPosition = paintedPosition + spacing
             BarcodeChecksum_Digits = iCode & "" & code39(L * 2)
         End If
-        paint_text(g, "bwbwbwbwb", code39(Codabar_getPos(code39, code39_size, "*") * 2 + 1))
+        paint_pattern(g, "bwbwbwbwb", code39(getPairPos(code39, code39_size, "*") * 2 + 1))
     End Sub
 
     ''' <summary>
@@ -1732,11 +1732,11 @@ L1:
         Dim weight As Integer
         Dim lastIndex As Integer
 
-        paint_text(g, "bwbwbw", "nnwwnn")
+        paint_pattern(g, "bwbwbw", "nnwwnn")
         weight = 1
         iSum = 0
         For i = Len(iCode) - 1 To 0 Step -1
-            iSum = iSum + Codabar_getPos(code11, code11_size, "" + substr(iCode, i, 1)) * weight
+            iSum = iSum + getPairPos(code11, code11_size, "" + substr(iCode, i, 1)) * weight
             weight = weight + 1
             If (weight = 11) Then
                 weight = 1
@@ -1746,7 +1746,7 @@ L1:
         weight = 2
         iSum = check1
         For i = Len(iCode) - 1 To 0 Step -1
-            iSum = iSum + Codabar_getPos(code11, code11_size, "" + substr(iCode, i, 1)) * weight
+            iSum = iSum + getPairPos(code11, code11_size, "" + substr(iCode, i, 1)) * weight
             weight = weight + 1
             If (weight = 10) Then
                 weight = 1
@@ -1757,24 +1757,24 @@ L1:
         lastIndex = Len(iCode) - 1
         For i = 0 To lastIndex
             newChar = CStr(substr(iCode, i, 1))
-            L = Codabar_getPos(code11, code11_size, newChar)
+            L = getPairPos(code11, code11_size, newChar)
             If L > -1 Then
                 ' Each character is followed by a narrow space, which the table pattern does
                 ' not include.
-                paint_text(g, "bwbwbw", code11(L * 2 + 1) & "n")
+                paint_pattern(g, "bwbwbw", code11(L * 2 + 1) & "n")
             End If
         Next i
 
         If (iBarCheckCharacter) Then
-            paint_text(g, "bwbwbw", code11(check1 * 2 + 1) & "n")
+            paint_pattern(g, "bwbwbw", code11(check1 * 2 + 1) & "n")
             BarcodeChecksum_Digits = iCode & code11(check1 * 2)
             If Len(iCode) > 10 Then
-                paint_text(g, "bwbwbw", code11(check2 * 2 + 1) & "n")
+                paint_pattern(g, "bwbwbw", code11(check2 * 2 + 1) & "n")
                 BarcodeChecksum_Digits &= code11(check2 * 2)
             End If
         End If
 
-        paint_text(g, "bwbwb", "nnwwn")
+        paint_pattern(g, "bwbwb", "nnwwn")
 
     End Sub
 
@@ -1791,10 +1791,10 @@ L1:
         Dim iSum As Integer = 0
         Dim lastIndex As Integer
 
-        paint_text(g, "bwbwbwbw", codabar(Codabar_getPos(codabar, codabar_size, "" & iBarCODABARStartChar) * 2 + 1) & "n")
-        iSum = Codabar_getPos(codabar, codabar_size, "" & iBarCODABARStartChar) + Codabar_getPos(codabar, codabar_size, "" & iBarCODABARStopChar)
+        paint_pattern(g, "bwbwbwbw", codabar(getPairPos(codabar, codabar_size, "" & iBarCODABARStartChar) * 2 + 1) & "n")
+        iSum = getPairPos(codabar, codabar_size, "" & iBarCODABARStartChar) + getPairPos(codabar, codabar_size, "" & iBarCODABARStopChar)
         For i = Len(iCode) - 1 To 0 Step -1
-            iSum = iSum + Codabar_getPos(codabar, codabar_size, "" + substr(iCode, i, 1))
+            iSum = iSum + getPairPos(codabar, codabar_size, "" + substr(iCode, i, 1))
         Next i
         check = iSum Mod 16
         If (check <> 0) Then check = 16 - check
@@ -1802,16 +1802,16 @@ L1:
         lastIndex = Len(iCode) - 1
         For i = 0 To lastIndex
             newChar = CStr(substr(iCode, i, 1))
-            L = Codabar_getPos(codabar, codabar_size, newChar)
+            L = getPairPos(codabar, codabar_size, newChar)
             If L > -1 Then
-                paint_text(g, "bwbwbwbw", codabar(L * 2 + 1) & "n")
+                paint_pattern(g, "bwbwbwbw", codabar(L * 2 + 1) & "n")
             End If
         Next i
         If (iBarCheckCharacter) Then
             BarcodeChecksum_Digits = iCode & codabar(check * 2)
-            paint_text(g, "bwbwbwbw", codabar(check * 2 + 1) & "n")
+            paint_pattern(g, "bwbwbwbw", codabar(check * 2 + 1) & "n")
         End If
-        paint_text(g, "bwbwbwb", codabar(Codabar_getPos(codabar, codabar_size, "" & iBarCODABARStopChar) * 2 + 1))
+        paint_pattern(g, "bwbwbwb", codabar(getPairPos(codabar, codabar_size, "" & iBarCODABARStopChar) * 2 + 1))
     End Sub
 
     ''' <summary>
@@ -1831,22 +1831,22 @@ L1:
         Dim iSum1 As Integer = 0
         Dim lastIndex As Integer
 
-        paint_text(g, "bw", "wn")
+        paint_pattern(g, "bw", "wn")
         iSum1 = 0
         uchars = ""
         oddo = True
         For i = Len(iCode) - 1 To 0 Step -1
             If (Not oddo) Then
-                iSum1 = iSum1 + Asc(Codabar_getPos(msi, msi_size, "" + substr(iCode, i, 1))) - 48
+                iSum1 = iSum1 + Asc(getPairPos(msi, msi_size, "" + substr(iCode, i, 1))) - 48
             End If
             If (oddo) Then
-                uchars = Codabar_getPos(msi, msi_size, "" + substr(iCode, i, 1)) & uchars
+                uchars = getPairPos(msi, msi_size, "" + substr(iCode, i, 1)) & uchars
             End If
             oddo = Not oddo
         Next i
         uchars = "" & Val(uchars) * 2
         For i = Len(uchars) - 1 To 0 Step -1
-            iSum1 = iSum1 + Asc(Codabar_getPos(msi, msi_size, "" + substr(uchars, i, 1))) - 48
+            iSum1 = iSum1 + Asc(getPairPos(msi, msi_size, "" + substr(uchars, i, 1))) - 48
         Next i
 
         lchecksum = iSum1 Mod 10
@@ -1855,16 +1855,16 @@ L1:
         lastIndex = Len(iCode) - 1
         For i = 0 To lastIndex
             newChar = CStr(substr(iCode, i, 1))
-            l = Codabar_getPos(msi, msi_size, newChar)
+            l = getPairPos(msi, msi_size, newChar)
             If l > -1 Then
-                paint_text(g, "bwbwbwbw", msi(l * 2 + 1))
+                paint_pattern(g, "bwbwbwbw", msi(l * 2 + 1))
             End If
         Next i
         If (iBarCheckCharacter) Then
-            paint_text(g, "bwbwbwbw", msi(lchecksum * 2 + 1))
+            paint_pattern(g, "bwbwbwbw", msi(lchecksum * 2 + 1))
             BarcodeChecksum_Digits = iCode & msi(lchecksum * 2)
         End If
-        paint_text(g, "bwb", "nwn")
+        paint_pattern(g, "bwb", "nwn")
 
     End Sub
 
@@ -1883,7 +1883,7 @@ L1:
         Dim lastIndex As Integer
         Dim lastChar As Integer
 
-        paint_text(g, "bwbwbwbwb", code39(Codabar_getPos(code39, code39_size, "*") * 2 + 1))
+        paint_pattern(g, "bwbwbwbwb", code39(getPairPos(code39, code39_size, "*") * 2 + 1))
         spacing = iBarIsize * iBarXsize
         If spacing = 0 Then spacing = 1
         paintedPosition = paintedPosition + spacing
@@ -1895,10 +1895,10 @@ L1:
                 lastChar = Len(extChars) - 1
                 For j = 0 To lastChar
                     newChar = CStr(substr(extChars, j, 1))
-                    L = Codabar_getPos(code39, code39_size, newChar)
+                    L = getPairPos(code39, code39_size, newChar)
                     If L > -1 Then
                         iSum = iSum + L
-                        paint_text(g, "bwbwbwbwb", code39(L * 2 + 1))
+                        paint_pattern(g, "bwbwbwbwb", code39(L * 2 + 1))
                         paintedPosition = paintedPosition + spacing
                     End If
                 Next j
@@ -1906,11 +1906,11 @@ L1:
         Next i
         If (iBarCheckCharacter) Then
             L = iSum Mod 43
-            paint_text(g, "bwbwbwbwb", code39(L * 2 + 1))
+            paint_pattern(g, "bwbwbwbwb", code39(L * 2 + 1))
             paintedPosition = paintedPosition + spacing
             BarcodeChecksum_Digits = iCode & "" & code39(L * 2)
         End If
-        paint_text(g, "bwbwbwbwb", code39(Codabar_getPos(code39, code39_size, "*") * 2 + 1))
+        paint_pattern(g, "bwbwbwbwb", code39(getPairPos(code39, code39_size, "*") * 2 + 1))
     End Sub
 
     ''' <summary>
@@ -1927,23 +1927,23 @@ L1:
         Dim weight As Integer
         Dim lastIndex As Integer
 
-        paint_text(g, "bwbwbw", "111141")
+        paint_pattern(g, "bwbwbw", "111141")
         lastIndex = Len(iCode)
         ' The bound includes one index past the end. substr returns "" there, and that is
         ' never found in the table.
         For i = 0 To lastIndex
             newChar = "" & substr(iCode, i, 1)
-            L = Codabar_getPos(code93, code93_size, newChar)
+            L = getPairPos(code93, code93_size, newChar)
             If L > -1 Then
                 iSum = iSum + L
-                paint_text(g, "bwbwbw", code93(L * 2 + 1))
+                paint_pattern(g, "bwbwbw", code93(L * 2 + 1))
             End If
         Next i
 
         weight = 1
         iSum = 0
         For i = Len(iCode) - 1 To 0 Step -1
-            iSum = iSum + Codabar_getPos(code93, code93_size, "" & substr(iCode, i, 1)) * weight
+            iSum = iSum + getPairPos(code93, code93_size, "" & substr(iCode, i, 1)) * weight
             weight = weight + 1
             If (weight = 21) Then
                 weight = 1
@@ -1953,7 +1953,7 @@ L1:
         weight = 2
         iSum = check1
         For i = Len(iCode) - 1 To 0 Step -1
-            iSum = iSum + Codabar_getPos(code93, code93_size, "" & substr(iCode, i, 1)) * weight
+            iSum = iSum + getPairPos(code93, code93_size, "" & substr(iCode, i, 1)) * weight
             weight = weight + 1
             If (weight = 16) Then
                 weight = 1
@@ -1962,12 +1962,12 @@ L1:
         check2 = iSum Mod 47
 
         If (iBarCheckCharacter) Then
-            paint_text(g, "bwbwbw", code93(check1 * 2 + 1))
-            paint_text(g, "bwbwbw", code93(check2 * 2 + 1))
+            paint_pattern(g, "bwbwbw", code93(check1 * 2 + 1))
+            paint_pattern(g, "bwbwbw", code93(check2 * 2 + 1))
             BarcodeChecksum_Digits = iCode & substr(code93(check1 * 2), 0, 1) & substr(code93(check2 * 2), 0, 1)
         End If
 
-        paint_text(g, "bwbwbwb", "1111411")
+        paint_pattern(g, "bwbwbwb", "1111411")
 
     End Sub
 
@@ -1988,7 +1988,7 @@ L1:
         Dim lastIndex As Integer
         Dim weight As Integer
 
-        paint_text(g, "bwbwbw", "111141")
+        paint_pattern(g, "bwbwbw", "111141")
         lastIndex = Len(iCode) - 1
         For i = 0 To lastIndex
             asciiValue = Asc(substr(iCode, i, 1))
@@ -1996,15 +1996,15 @@ L1:
                 extChars = code93ext_map(asciiValue)
                 If Len(extChars) = 3 Then
                     newChar = substr(extChars, 0, 1) + substr(extChars, 1, 1)
-                    L = Codabar_getPos(code93, code93_size, newChar)
-                    paint_text(g, "bwbwbw", code93(L * 2 + 1))
+                    L = getPairPos(code93, code93_size, newChar)
+                    paint_pattern(g, "bwbwbw", code93(L * 2 + 1))
                     newChar = substr(extChars, 2, 1)
                 Else
                     newChar = substr(extChars, 0, 1)
                 End If
-                L = Codabar_getPos(code93, code93_size, newChar)
+                L = getPairPos(code93, code93_size, newChar)
                 iSum = iSum + L
-                paint_text(g, "bwbwbw", code93(L * 2 + 1))
+                paint_pattern(g, "bwbwbw", code93(L * 2 + 1))
             End If
         Next i
 
@@ -2016,13 +2016,13 @@ L1:
                 extChars = code93ext_map(asciiValue)
                 If Len(extChars) = 3 Then
                     newChar = substr(extChars, 0, 1) + substr(extChars, 1, 1)
-                    L = Codabar_getPos(code93, code93_size, newChar)
+                    L = getPairPos(code93, code93_size, newChar)
                     ' Counting from the right, the letter comes before its shift token. So the
                     ' letter takes the current weight, the token takes the next one, and the
                     ' weight advances twice with wraparound.
                     iSum = iSum + L * (weight Mod 20 + 1)
                     newChar = substr(extChars, 2, 1)
-                    L = Codabar_getPos(code93, code93_size, newChar)
+                    L = getPairPos(code93, code93_size, newChar)
                     iSum = iSum + L * weight
                     weight = weight + 1
                     If (weight = 21) Then
@@ -2034,7 +2034,7 @@ L1:
                     End If
                 Else
                     newChar = substr(extChars, 0, 1)
-                    L = Codabar_getPos(code93, code93_size, newChar)
+                    L = getPairPos(code93, code93_size, newChar)
                     iSum = iSum + L * weight
                     weight = weight + 1
                     If (weight = 21) Then
@@ -2052,10 +2052,10 @@ L1:
                 extChars = code93ext_map(asciiValue)
                 If Len(extChars) = 3 Then
                     newChar = substr(extChars, 0, 1) + substr(extChars, 1, 1)
-                    L = Codabar_getPos(code93, code93_size, newChar)
+                    L = getPairPos(code93, code93_size, newChar)
                     iSum = iSum + L * (weight Mod 15 + 1)
                     newChar = substr(extChars, 2, 1)
-                    L = Codabar_getPos(code93, code93_size, newChar)
+                    L = getPairPos(code93, code93_size, newChar)
                     iSum = iSum + L * weight
                     weight = weight + 1
                     If (weight = 16) Then
@@ -2067,7 +2067,7 @@ L1:
                     End If
                 Else
                     newChar = substr(extChars, 0, 1)
-                    L = Codabar_getPos(code93, code93_size, newChar)
+                    L = getPairPos(code93, code93_size, newChar)
                     iSum = iSum + L * weight
                     weight = weight + 1
                     If (weight = 16) Then
@@ -2079,16 +2079,16 @@ L1:
         check2 = iSum Mod 47
 
         If (iBarCheckCharacter) Then
-            paint_text(g, "bwbwbw", code93(check1 * 2 + 1))
-            paint_text(g, "bwbwbw", code93(check2 * 2 + 1))
+            paint_pattern(g, "bwbwbw", code93(check1 * 2 + 1))
+            paint_pattern(g, "bwbwbw", code93(check2 * 2 + 1))
             BarcodeChecksum_Digits = iCode & substr(code93(check1 * 2), 0, 1) & substr(code93(check2 * 2), 0, 1)
         End If
 
-        paint_text(g, "bwbwbwb", "1111411")
+        paint_pattern(g, "bwbwbwb", "1111411")
     End Sub
 
-    Private Sub paint_text(ByVal g As Graphics, ByVal chars As String, ByVal pattern As String)
-        paint_text1(g, chars, pattern, paintedPositionY)
+    Private Sub paint_pattern(ByVal g As Graphics, ByVal chars As String, ByVal pattern As String)
+        paint_pattern_at(g, chars, pattern, paintedPositionY)
     End Sub
 
     ''' <summary>
@@ -2096,7 +2096,7 @@ L1:
     ''' pattern gives its width. 'n' and '1' mean narrow, 'w' means wide, and '2' to '4' mean
     ''' multiples of narrow. Any other width code draws nothing and does not move the cursor.
     ''' </summary>
-    Private Sub paint_text1(ByVal g As Graphics, ByVal chars As String, ByVal pattern As String, ByVal barTop As Integer)
+    Private Sub paint_pattern_at(ByVal g As Graphics, ByVal chars As String, ByVal pattern As String, ByVal barTop As Integer)
 
 
         Dim i As Integer
@@ -2131,7 +2131,7 @@ L1:
         ' keeps later data bars at the normal height. The offset argument is not used in
         ' drawing.
         paintedExtraHeight = iBarExtraHeight
-        paint_text1(g, chars, pattern, paintedPositionY)
+        paint_pattern_at(g, chars, pattern, paintedPositionY)
         paintedExtraHeight = 0
     End Sub
 
@@ -2325,7 +2325,7 @@ L1:
         If Me.BarType = tbarType.EAN13 Then paintEAN13(g)
         If Me.BarType = tbarType.UPCA Then paintUPCA(g)
         If Me.BarType = tbarType.UPCE Then paintUPCE(g)
-        If Me.BarType = tbarType.CODE128 Then ipaint_code128UCC(g)
+        If Me.BarType = tbarType.CODE128 Then ipaint_code128(g)
         If Me.BarType = tbarType.EAN128 Then ipaint_code128UCC_c_or_B_or_A(g)
         If Me.BarType = tbarType.CODE93EXT Then ipaint_code93ext(g)
         If Me.BarType = tbarType.IND25 Then paint_ind25(g)
