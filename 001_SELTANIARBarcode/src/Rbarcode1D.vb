@@ -1002,7 +1002,7 @@ L1:
         Dim i As Integer
         Dim oarray() As String
         Dim L As Integer
-        Dim nPosOCRB As String
+        Dim parity As String
         Dim checksum As Integer
         L = 0
         checksum = 0
@@ -1017,7 +1017,7 @@ L1:
             paintedLeftStart = paintedPosition
             ' Val of a non-digit gives 0, so a bad first character falls back to the all-A
             ' parity row.
-            nPosOCRB = EAN13_parity(CInt(Val(substr(iCode, 0, 1))))
+            parity = EAN13_parity(CInt(Val(substr(iCode, 0, 1))))
             L = getPairPos(EAN_leftA, EAN_leftA_size, "" + substr(iCode, 1, 1))
             If L > -1 Then paint_pattern(g, "wbwb", EAN_leftA(L * 2 + 1))
             For i = 2 To 11
@@ -1027,7 +1027,7 @@ L1:
                     oarray = EAN_leftA
                     ' Index i uses parity letter i−2, because the five-letter parity strings
                     ' cover indices 2 to 6 only.
-                    If (substr(nPosOCRB, i - 2, 1) = "B") Then oarray = EAN_leftB
+                    If (substr(parity, i - 2, 1) = "B") Then oarray = EAN_leftB
                     L = getPairPos(oarray, EAN_leftB_size, newChar)
                     If L > -1 Then paint_pattern(g, "wbwb", oarray(L * 2 + 1))
                 Else
@@ -1068,9 +1068,9 @@ L1:
         Dim L As Integer
         Dim chars As String
         Dim oarray() As String
-        Dim iSum4 As Integer
-        Dim checksum2 As Integer
-        Dim temp As Integer
+        Dim sum As Integer
+        Dim weight As Integer
+        Dim tableSize As Integer
 
         L = 0
         lchecksum = 0
@@ -1078,14 +1078,14 @@ L1:
         If (iBarCode128Set = tCode128Type.code128B) Then oarray = code128subsetB
         ' The starting sum is the start code value of the set: 103 for A, 104 for B, 105 for
         ' C. The start symbol carries weight 1.
-        iSum4 = 103
+        sum = 103
         If (iBarCode128Set = tCode128Type.code128B) Then
             oarray = code128subsetB
-            iSum4 = 104
+            sum = 104
         End If
         If (iBarCode128Set = tCode128Type.code128C) Then
             oarray = code128subsetC
-            iSum4 = 105
+            sum = 105
         End If
 
         If (iBarCode128Set = tCode128Type.code128B) Then
@@ -1098,7 +1098,7 @@ L1:
             paint_pattern(g, "bwbwbw", "211412")
         End If
 
-        checksum2 = 1
+        weight = 1
         For i = 0 To Len(iCode) - 1
             newChar = "" & substr(iCode, i, 1)
             ' Set C consumes two characters per symbol. i is moved forward inside the loop,
@@ -1114,8 +1114,8 @@ L1:
                     ' code128subsetC is the two-digit text of n, so looking up "16".."25"
                     ' finds that value. Example: a trailing "7" is looked up as "23".
                     L = getPos(code128subsetC, code128subsetC_size, "_100")
-                    iSum4 = iSum4 + L * checksum2
-                    checksum2 = checksum2 + 1
+                    sum = sum + L * weight
+                    weight = weight + 1
                     paint_pattern(g, "bwbwbw", code128_pattern(L))
                     chars = "" & Val(chars) + 16
                 End If
@@ -1123,28 +1123,28 @@ L1:
 
                 If (L >= 0) Then
                     paint_pattern(g, "bwbwbw", code128_pattern(L))
-                    iSum4 = iSum4 + L * checksum2
+                    sum = sum + L * weight
                 End If
             Else
-                temp = code128abc_size
+                tableSize = code128abc_size
                 If (iBarCode128Set = tCode128Type.code128B) Then
-                    temp = code128subsetB_size
+                    tableSize = code128subsetB_size
                 End If
-                L = getPos(oarray, temp, newChar)
+                L = getPos(oarray, tableSize, newChar)
                 If (L >= 0) Then
                     paint_pattern(g, "bwbwbw", code128_pattern(L))
-                    iSum4 = iSum4 + L * checksum2
+                    sum = sum + L * weight
                 End If
 
             End If
-            checksum2 = checksum2 + 1
+            weight = weight + 1
 
         Next i
 
         If (iBarCheckCharacter) Then
             ' The check value is the weighted sum mod 103. It indexes code128_pattern
             ' directly, because pattern index equals symbol value.
-            lchecksum = iSum4 Mod 103
+            lchecksum = sum Mod 103
             paint_pattern(g, "bwbwbw", code128_pattern(lchecksum))
         End If
 
@@ -1232,15 +1232,15 @@ L1:
         Dim actualSet As tCode128Type
         Dim done As Boolean
         Dim i As Integer
-        Dim iSum4 As Integer
+        Dim value As Integer
         Dim L As Integer
         Dim newCharBuild As String
         Dim oarray() As String
         Dim iSum As Integer
-        Dim iChecksum2 As Integer
-        Dim temp As Integer
+        Dim weight As Integer
+        Dim tableSize As Integer
 
-        iSum4 = 0
+        value = 0
         lchecksum = 0
         ' This assignment persists on the control and fixes the start code to 105, so the
         ' three set tests below always take the set C branch.
@@ -1268,7 +1268,7 @@ L1:
         End If
 
         actualSet = iBarCode128Set
-        iChecksum2 = 1
+        weight = 1
 
 
         For i = 0 To Len(iCode) - 1
@@ -1288,10 +1288,10 @@ L1:
             ' The value-102 symbol goes right after the start code, only once, and takes
             ' checksum weight 1.
             If (iSum = 105) Then
-                iSum4 = getPos(code128subsetC, code128subsetC_size, "_102")
-                paint_pattern(g, "bwbwbw", code128_pattern(iSum4))
-                iSum = iSum + iSum4 * iChecksum2
-                iChecksum2 = iChecksum2 + 1
+                value = getPos(code128subsetC, code128subsetC_size, "_102")
+                paint_pattern(g, "bwbwbw", code128_pattern(value))
+                iSum = iSum + value * weight
+                weight = weight + 1
             End If
 
 
@@ -1303,10 +1303,10 @@ L1:
                 ' skips the second digit.
                 If (i < Len(iCode) - 1 AndAlso (isDigit(newCharBuild) And isDigit(CStr(substr(iCode, i + 1, 1))))) Then
                     newCharBuild = newCharBuild & substr(iCode, i + 1, 1)
-                    iSum4 = getPos(code128subsetC, code128subsetC_size, newCharBuild)
-                    If (iSum4 >= 0) Then
-                        paint_pattern(g, "bwbwbw", code128_pattern(iSum4))
-                        iSum = iSum + iSum4 * iChecksum2
+                    value = getPos(code128subsetC, code128subsetC_size, newCharBuild)
+                    If (value >= 0) Then
+                        paint_pattern(g, "bwbwbw", code128_pattern(value))
+                        iSum = iSum + value * weight
                     End If
 
                     done = True
@@ -1314,10 +1314,10 @@ L1:
                 End If
 
                 If (Not done And Not isDigit(newCharBuild)) Then
-                    iSum4 = getPos(code128subsetC, code128subsetC_size, newChar)
-                    If (iSum4 >= 0) Then
-                        paint_pattern(g, "bwbwbw", code128_pattern(iSum4))
-                        iSum = iSum + iSum4 * iChecksum2
+                    value = getPos(code128subsetC, code128subsetC_size, newChar)
+                    If (value >= 0) Then
+                        paint_pattern(g, "bwbwbw", code128_pattern(value))
+                        iSum = iSum + value * weight
                         done = True
                     End If
                 End If
@@ -1327,19 +1327,19 @@ L1:
                     If (i < Len(iCode) - 1 AndAlso findNextControlChar(iCode, i + 1) < findNextLowercase(iCode, i + 1)) Then
                         actualSet = tCode128Type.code128A
                     End If
-                    iSum4 = getPos(code128subsetC, code128subsetC_size, "_100")
+                    value = getPos(code128subsetC, code128subsetC_size, "_100")
 
                     If (actualSet = tCode128Type.code128A) Then
-                        iSum4 = getPos(code128subsetC, code128subsetC_size, "_101")
+                        value = getPos(code128subsetC, code128subsetC_size, "_101")
 
                     End If
-                    iSum = iSum + iSum4 * iChecksum2
-                    iChecksum2 = iChecksum2 + 1
-                    paint_pattern(g, "bwbwbw", code128_pattern(iSum4))
-                    iSum4 = getPos(code128subsetB, code128subsetB_size, newChar)
-                    If (iSum4 >= 0) Then
-                        paint_pattern(g, "bwbwbw", code128_pattern(iSum4))
-                        iSum = iSum + iSum4 * iChecksum2
+                    iSum = iSum + value * weight
+                    weight = weight + 1
+                    paint_pattern(g, "bwbwbw", code128_pattern(value))
+                    value = getPos(code128subsetB, code128subsetB_size, newChar)
+                    If (value >= 0) Then
+                        paint_pattern(g, "bwbwbw", code128_pattern(value))
+                        iSum = iSum + value * weight
 
                     End If
                     done = True
@@ -1355,7 +1355,7 @@ L1:
                         L = getPos(code128subsetC, code128subsetC_size, "_101")
                     End If
                     paint_pattern(g, "bwbwbw", code128_pattern(L))
-                    iSum = iSum + L * iChecksum2
+                    iSum = iSum + L * weight
                     i = i - 1
                 End If
             ElseIf (code128NextSet(iCode, i) = tCode128Type.code128C) Then
@@ -1364,67 +1364,67 @@ L1:
                     L = getPos(code128abc, code128abc_size, "_99")
                 End If
                 paint_pattern(g, "bwbwbw", code128_pattern(L))
-                iSum = iSum + L * iChecksum2
+                iSum = iSum + L * weight
                 actualSet = tCode128Type.code128C
                 i = i - 1
             Else
                 ' Process B or A characters
-                temp = code128abc_size
+                tableSize = code128abc_size
                 If (actualSet = tCode128Type.code128B) Then
-                    temp = code128subsetB_size
+                    tableSize = code128subsetB_size
                 End If
                 If (actualSet = tCode128Type.code128C) Then
-                    temp = code128subsetC_size
+                    tableSize = code128subsetC_size
                 End If
-                iSum4 = getPos(oarray, temp, newChar)
+                value = getPos(oarray, tableSize, newChar)
 
                 ' A character missing from set A but present in set B gets either a
                 ' one-character shift (_98) or a full switch to B. The choice depends on
                 ' whether a control character or a lowercase letter comes first from here.
-                If ((actualSet = tCode128Type.code128A) And (iSum4 = -1)) AndAlso getPos(code128subsetB, code128subsetB_size, newChar) >= 0 Then
+                If ((actualSet = tCode128Type.code128A) And (value = -1)) AndAlso getPos(code128subsetB, code128subsetB_size, newChar) >= 0 Then
                     L = 0
                     If (findNextControlChar(iCode, i) < findNextLowercase(iCode, i)) Then
-                        L = getPos(oarray, temp, "_98")
+                        L = getPos(oarray, tableSize, "_98")
                     Else
-                        L = getPos(oarray, temp, "_100")
+                        L = getPos(oarray, tableSize, "_100")
                         actualSet = tCode128Type.code128B
                     End If
                     paint_pattern(g, "bwbwbw", code128_pattern(L))
-                    iSum = iSum + L * iChecksum2
-                    iChecksum2 = iChecksum2 + 1
+                    iSum = iSum + L * weight
+                    weight = weight + 1
                     oarray = code128subsetB
-                    temp = code128subsetB_size
+                    tableSize = code128subsetB_size
                 End If
-                iSum4 = getPos(oarray, temp, newChar)
+                value = getPos(oarray, tableSize, newChar)
 
                 ' This is the mirror case for set B: a character only in set A gets a shift or
                 ' a full switch to A. The comparison is reversed compared with the branch
                 ' above.
-                If ((actualSet = tCode128Type.code128B) And (iSum4 = -1)) AndAlso getPos(code128abc, code128abc_size, newChar) >= 0 Then
+                If ((actualSet = tCode128Type.code128B) And (value = -1)) AndAlso getPos(code128abc, code128abc_size, newChar) >= 0 Then
                     L = 0
                     If (findNextControlChar(iCode, i) > findNextLowercase(iCode, i)) Then
-                        L = getPos(oarray, temp, "_98")
+                        L = getPos(oarray, tableSize, "_98")
                     Else
-                        L = getPos(oarray, temp, "_101")
+                        L = getPos(oarray, tableSize, "_101")
                         actualSet = tCode128Type.code128A
                     End If
                     paint_pattern(g, "bwbwbw", code128_pattern(L))
-                    iSum = iSum + L * iChecksum2
-                    iChecksum2 = iChecksum2 + 1
+                    iSum = iSum + L * weight
+                    weight = weight + 1
                     oarray = code128abc
-                    temp = code128abc_size
+                    tableSize = code128abc_size
                 End If
-                iSum4 = getPos(oarray, temp, newChar)
+                value = getPos(oarray, tableSize, newChar)
 
-                If (iSum4 >= 0) Then
-                    paint_pattern(g, "bwbwbw", code128_pattern(iSum4))
-                    iSum = iSum + iSum4 * iChecksum2
+                If (value >= 0) Then
+                    paint_pattern(g, "bwbwbw", code128_pattern(value))
+                    iSum = iSum + value * weight
                 End If
             End If
             ' Every symbol moves the weight up by one. Switch and shift symbols already bumped
             ' it where they were painted, so the weights stay aligned with the symbol
             ' positions.
-            iChecksum2 = iChecksum2 + 1
+            weight = weight + 1
         Next i
 
         ' Calculate checksum
@@ -1825,31 +1825,31 @@ L1:
         Dim newChar As String
         Dim lchecksum As Integer
         Dim i As Integer
-        Dim oddo As Boolean
-        Dim uchars As String
+        Dim odd As Boolean
+        Dim oddDigits As String
         Dim l As Integer = 0
-        Dim iSum1 As Integer = 0
+        Dim iSum As Integer = 0
         Dim lastIndex As Integer
 
         paint_pattern(g, "bw", "wn")
-        iSum1 = 0
-        uchars = ""
-        oddo = True
+        iSum = 0
+        oddDigits = ""
+        odd = True
         For i = Len(iCode) - 1 To 0 Step -1
-            If (Not oddo) Then
-                iSum1 = iSum1 + Asc(getPairPos(msi, msi_size, "" + substr(iCode, i, 1))) - 48
+            If (Not odd) Then
+                iSum = iSum + Asc(getPairPos(msi, msi_size, "" + substr(iCode, i, 1))) - 48
             End If
-            If (oddo) Then
-                uchars = getPairPos(msi, msi_size, "" + substr(iCode, i, 1)) & uchars
+            If (odd) Then
+                oddDigits = getPairPos(msi, msi_size, "" + substr(iCode, i, 1)) & oddDigits
             End If
-            oddo = Not oddo
+            odd = Not odd
         Next i
-        uchars = "" & Val(uchars) * 2
-        For i = Len(uchars) - 1 To 0 Step -1
-            iSum1 = iSum1 + Asc(getPairPos(msi, msi_size, "" + substr(uchars, i, 1))) - 48
+        oddDigits = "" & Val(oddDigits) * 2
+        For i = Len(oddDigits) - 1 To 0 Step -1
+            iSum = iSum + Asc(getPairPos(msi, msi_size, "" + substr(oddDigits, i, 1))) - 48
         Next i
 
-        lchecksum = iSum1 Mod 10
+        lchecksum = iSum Mod 10
         If (lchecksum <> 0) Then lchecksum = 10 - lchecksum
 
         lastIndex = Len(iCode) - 1
@@ -2289,7 +2289,7 @@ L1:
     ''' from fields that the symbology painters fill in.
     ''' </summary>
     Public Sub paintBarcode(ByVal g As Graphics)
-        Dim bgBrush As New SolidBrush(iBarFontColor)
+        Dim textBrush As New SolidBrush(iBarFontColor)
 
         ' The notice is shown at most once per control, because the flag is cleared right
         ' after. It is an application-modal box raised from inside a paint.
@@ -2363,7 +2363,6 @@ L1:
         If (iBarDrawText) Then
 
             Dim wt As Long
-            Dim iChecksum As Integer
             Dim newChar As String
             Dim m As Long
             Dim iOffset As Integer
@@ -2386,10 +2385,10 @@ L1:
                 If (Me.BarType = tbarType.EAN8 Or Me.BarType = tbarType.UPCA Or Me.BarType = tbarType.UPCE Or Me.BarType = tbarType.EAN13) Then
                     ' This centres the supplement text over the supplement bars, never
                     ' starting left of them.
-                    iChecksum = CInt((paintedSupEnd - paintedSupStart - Len(paintedSupplementText) * wt) / 2)
-                    If iChecksum < 0 Then iChecksum = 0
-                    textLocation = New PointF(paintedSupStart + iChecksum, iBartopMargin + paintedSupOffset - 2)
-                    g.DrawString(paintedSupplementText, iBarFont, bgBrush, textLocation)
+                    iOffset = CInt((paintedSupEnd - paintedSupStart - Len(paintedSupplementText) * wt) / 2)
+                    If iOffset < 0 Then iOffset = 0
+                    textLocation = New PointF(paintedSupStart + iOffset, iBartopMargin + paintedSupOffset - 2)
+                    g.DrawString(paintedSupplementText, iBarFont, textBrush, textLocation)
 
                 End If
             End If
@@ -2398,9 +2397,9 @@ L1:
                 iOffset = CInt((paintedEndPosition - iBarleftMargin - Len(BarcodeChecksum_Digits) * wt) / 2)
                 If iOffset < 0 Then iOffset = 0
                 textLocation = New PointF(iBarleftMargin + iOffset, iBarPostnetHeightTallBar + m + 1 + iBartopMargin)
-                g.DrawString(BarcodeChecksum_Digits, iBarFont, bgBrush, textLocation)
+                g.DrawString(BarcodeChecksum_Digits, iBarFont, textBrush, textLocation)
                 paintedPositionY = CInt(textLocation.Y + m)
-                bgBrush.Dispose()
+                textBrush.Dispose()
                 Exit Sub
             End If
 
@@ -2408,28 +2407,28 @@ L1:
             ' For EAN-13, the first digit goes left of the left margin, and digits 1–6 and
             ' 7–12 are each centred under their half between the guards.
             If Me.BarType = tbarType.EAN13 And iBarguardBars And Len(BarcodeChecksum_Digits) >= 13 Then
-                iChecksum = 0
+                iOffset = 0
                 textLocation = New PointF(iBarleftMargin - wt - 2, paintedBarHeight + 4 + iBartopMargin)
-                g.DrawString(CStr(substr(BarcodeChecksum_Digits, 0, 1)), iBarFont, bgBrush, textLocation)
+                g.DrawString(CStr(substr(BarcodeChecksum_Digits, 0, 1)), iBarFont, textBrush, textLocation)
 
 
-                Dim tempf8 As Single
-                tempf8 = paintedLeftEnd - paintedLeftStart
+                Dim halfWidth As Single
+                halfWidth = paintedLeftEnd - paintedLeftStart
                 textmesurement = g.MeasureString(CStr(substr(BarcodeChecksum_Digits, 1, 6)), iBarFont)
-                iChecksum = CInt((tempf8 - textmesurement.Width) / 2)
-                If iChecksum < 0 Then iChecksum = 0
-                textLocation = New PointF(paintedLeftStart + iChecksum, paintedBarHeight + 4 + iBartopMargin)
-                g.DrawString(CStr(substr(BarcodeChecksum_Digits, 1, 6)), iBarFont, bgBrush, textLocation)
+                iOffset = CInt((halfWidth - textmesurement.Width) / 2)
+                If iOffset < 0 Then iOffset = 0
+                textLocation = New PointF(paintedLeftStart + iOffset, paintedBarHeight + 4 + iBartopMargin)
+                g.DrawString(CStr(substr(BarcodeChecksum_Digits, 1, 6)), iBarFont, textBrush, textLocation)
 
-                tempf8 = paintedRightEnd - paintedRightStart
+                halfWidth = paintedRightEnd - paintedRightStart
                 textmesurement = g.MeasureString(CStr(substr(BarcodeChecksum_Digits, 7, 6)), iBarFont)
-                iChecksum = CInt((tempf8 - textmesurement.Width) / 2)
-                If iChecksum < 0 Then iChecksum = 0
-                textLocation = New PointF(paintedRightStart + iChecksum, paintedBarHeight + 4 + iBartopMargin)
-                g.DrawString(CStr(substr(BarcodeChecksum_Digits, 7, 6)), iBarFont, bgBrush, textLocation)
+                iOffset = CInt((halfWidth - textmesurement.Width) / 2)
+                If iOffset < 0 Then iOffset = 0
+                textLocation = New PointF(paintedRightStart + iOffset, paintedBarHeight + 4 + iBartopMargin)
+                g.DrawString(CStr(substr(BarcodeChecksum_Digits, 7, 6)), iBarFont, textBrush, textLocation)
 
                 paintedPositionY = CInt(paintedBarHeight + m + 1 + iBartopMargin)
-                bgBrush.Dispose()
+                textBrush.Dispose()
                 Exit Sub
             End If
 
@@ -2438,32 +2437,32 @@ L1:
             ' are centred under the halves, and the check digit goes after the end guard.
             If Me.BarType = tbarType.UPCA And iBarguardBars And Len(BarcodeChecksum_Digits) >= 12 Then
 
-                iChecksum = 0
+                iOffset = 0
                 textLocation = New PointF(iBarleftMargin - wt, paintedBarHeight + 4 + iBartopMargin)
-                g.DrawString(CStr(substr(BarcodeChecksum_Digits, 0, 1)), iBarFont, bgBrush, textLocation)
+                g.DrawString(CStr(substr(BarcodeChecksum_Digits, 0, 1)), iBarFont, textBrush, textLocation)
 
-                Dim tempf7 As Single
-                tempf7 = paintedLeftEnd - paintedLeftStart
+                Dim halfWidth As Single
+                halfWidth = paintedLeftEnd - paintedLeftStart
                 textmesurement = g.MeasureString(CStr(substr(BarcodeChecksum_Digits, 1, 5)), iBarFont)
-                iChecksum = CInt((tempf7 - textmesurement.Width) / 2)
-                If iChecksum < 0 Then iChecksum = 0
-                textLocation = New PointF(paintedLeftStart + iChecksum, paintedBarHeight + 4 + iBartopMargin)
-                g.DrawString(CStr(substr(BarcodeChecksum_Digits, 1, 5)), iBarFont, bgBrush, textLocation)
+                iOffset = CInt((halfWidth - textmesurement.Width) / 2)
+                If iOffset < 0 Then iOffset = 0
+                textLocation = New PointF(paintedLeftStart + iOffset, paintedBarHeight + 4 + iBartopMargin)
+                g.DrawString(CStr(substr(BarcodeChecksum_Digits, 1, 5)), iBarFont, textBrush, textLocation)
 
-                tempf7 = paintedRightEnd - paintedRightStart
+                halfWidth = paintedRightEnd - paintedRightStart
                 textmesurement = g.MeasureString(CStr(substr(BarcodeChecksum_Digits, 6, 5)), iBarFont)
-                iChecksum = CInt((tempf7 - textmesurement.Width) / 2)
-                If iChecksum < 0 Then iChecksum = 0
-                textLocation = New PointF(paintedRightStart + iChecksum, paintedBarHeight + 4 + iBartopMargin)
-                g.DrawString(CStr(substr(BarcodeChecksum_Digits, 6, 5)), iBarFont, bgBrush, textLocation)
+                iOffset = CInt((halfWidth - textmesurement.Width) / 2)
+                If iOffset < 0 Then iOffset = 0
+                textLocation = New PointF(paintedRightStart + iOffset, paintedBarHeight + 4 + iBartopMargin)
+                g.DrawString(CStr(substr(BarcodeChecksum_Digits, 6, 5)), iBarFont, textBrush, textLocation)
 
                 ' add check character
                 textLocation = New PointF(paintedEndPosition + 3, paintedBarHeight + 4 + iBartopMargin)
-                g.DrawString(CStr(substr(BarcodeChecksum_Digits, 11, 2)), iBarFont, bgBrush, textLocation)
+                g.DrawString(CStr(substr(BarcodeChecksum_Digits, 11, 2)), iBarFont, textBrush, textLocation)
 
                 paintedPositionY = CInt(paintedBarHeight + m + 1 + iBartopMargin)
 
-                bgBrush.Dispose()
+                textBrush.Dispose()
                 Exit Sub
             End If
 
@@ -2471,27 +2470,27 @@ L1:
             ' measuring one while drawing the other gives the same text.
             If (Me.BarType = tbarType.EAN8 And iBarguardBars And Len(BarcodeChecksum_Digits) >= 8) Then
 
-                iChecksum = 0
-                Dim tempf6 As Single
-                tempf6 = paintedLeftEnd - paintedLeftStart
+                iOffset = 0
+                Dim halfWidth As Single
+                halfWidth = paintedLeftEnd - paintedLeftStart
                 textmesurement = g.MeasureString(CStr(substr(BarcodeChecksum_Digits, 0, 4)), iBarFont)
-                iChecksum = CInt((tempf6 - textmesurement.Width) / 2)
-                If iChecksum < 0 Then iChecksum = 0
-                textLocation = New PointF(paintedLeftStart + iChecksum, paintedBarHeight + 4 + iBartopMargin)
-                g.DrawString(CStr(substr(iCode, 0, 4)), iBarFont, bgBrush, textLocation)
+                iOffset = CInt((halfWidth - textmesurement.Width) / 2)
+                If iOffset < 0 Then iOffset = 0
+                textLocation = New PointF(paintedLeftStart + iOffset, paintedBarHeight + 4 + iBartopMargin)
+                g.DrawString(CStr(substr(iCode, 0, 4)), iBarFont, textBrush, textLocation)
 
-                tempf6 = paintedRightEnd - paintedRightStart
+                halfWidth = paintedRightEnd - paintedRightStart
                 textmesurement = g.MeasureString(CStr(substr(BarcodeChecksum_Digits, 4, 4)), iBarFont)
-                iChecksum = CInt((tempf6 - textmesurement.Width) / 2)
-                If iChecksum < 0 Then iChecksum = 0
-                textLocation = New PointF(paintedRightStart + iChecksum, paintedBarHeight + 4 + iBartopMargin)
-                g.DrawString(CStr(substr(iCode, 4, 4)), iBarFont, bgBrush, textLocation)
+                iOffset = CInt((halfWidth - textmesurement.Width) / 2)
+                If iOffset < 0 Then iOffset = 0
+                textLocation = New PointF(paintedRightStart + iOffset, paintedBarHeight + 4 + iBartopMargin)
+                g.DrawString(CStr(substr(iCode, 4, 4)), iBarFont, textBrush, textLocation)
 
 
                 paintedPositionY = CInt(paintedBarHeight + m + 1 + iBartopMargin)
 
 
-                bgBrush.Dispose()
+                textBrush.Dispose()
                 Exit Sub
             End If
 
@@ -2499,38 +2498,38 @@ L1:
             ' For UPC-E, digit 0 of the full code is drawn to the left, and the six compressed
             ' digits are centred between the guards.
             If (Me.BarType = tbarType.UPCE And iBarguardBars) Then
-                iChecksum = 0
+                iOffset = 0
 
                 textLocation = New PointF(iBarleftMargin - wt - 2, paintedBarHeight + 4 + iBartopMargin)
-                g.DrawString(CStr(substr(iCode, 0, 1)), iBarFont, bgBrush, textLocation)
+                g.DrawString(CStr(substr(iCode, 0, 1)), iBarFont, textBrush, textLocation)
 
-                Dim tempf5 As Single
-                tempf5 = paintedRightEnd - paintedLeftStart
+                Dim digitsWidth As Single
+                digitsWidth = paintedRightEnd - paintedLeftStart
                 textmesurement = g.MeasureString(BarcodeChecksum_Digits, iBarFont)
-                iChecksum = CInt((tempf5 - textmesurement.Width) / 2)
-                If iChecksum < 0 Then iChecksum = 0
-                textLocation = New PointF(paintedLeftStart + iChecksum, paintedBarHeight + 4 + iBartopMargin)
-                g.DrawString(BarcodeChecksum_Digits, iBarFont, bgBrush, textLocation)
+                iOffset = CInt((digitsWidth - textmesurement.Width) / 2)
+                If iOffset < 0 Then iOffset = 0
+                textLocation = New PointF(paintedLeftStart + iOffset, paintedBarHeight + 4 + iBartopMargin)
+                g.DrawString(BarcodeChecksum_Digits, iBarFont, textBrush, textLocation)
 
                 paintedPositionY = CInt(paintedBarHeight + m + 1 + iBartopMargin)
-                bgBrush.Dispose()
+                textBrush.Dispose()
                 Exit Sub
             End If
 
 
-            Dim tempf1 As Single
+            Dim symbolWidth As Single
 
-            tempf1 = paintedEndPosition - iBarleftMargin
+            symbolWidth = paintedEndPosition - iBarleftMargin
             textmesurement = g.MeasureString(BarcodeChecksum_Digits, iBarFont)
-            iOffset = CInt((tempf1 - textmesurement.Width) / 2)
+            iOffset = CInt((symbolWidth - textmesurement.Width) / 2)
             If iOffset < 0 Then iOffset = 0
             If (iBarOnTop = False) Then
                 textLocation = New PointF(iBarleftMargin + iOffset, paintedBarHeight + iBartopMargin + 4)
-                g.DrawString(BarcodeChecksum_Digits, iBarFont, bgBrush, textLocation)
+                g.DrawString(BarcodeChecksum_Digits, iBarFont, textBrush, textLocation)
             Else
                 ' Text on top is drawn at y = 4 whatever the top margin is.
                 textLocation = New PointF(iBarleftMargin + iOffset, 4)
-                g.DrawString(BarcodeChecksum_Digits, iBarFont, bgBrush, textLocation)
+                g.DrawString(BarcodeChecksum_Digits, iBarFont, textBrush, textLocation)
             End If
 
             ' After the text, paintedHeight reports the bottom of the text line.
@@ -2540,7 +2539,7 @@ L1:
         End If
 
 
-        bgBrush.Dispose()
+        textBrush.Dispose()
     End Sub
 
 
