@@ -828,7 +828,6 @@ L1:
         position2 = 0
         ichar1 = ""
         ichar2 = ""
-        Dim unusedIndex As Integer = 0
         ' Get chars to print
         chars = iCode
 
