@@ -84,10 +84,10 @@ Public Class Rbarcode1DTests
         Assert.Equal("File", Decode(bmp, BarcodeFormat.CODE_128))
     End Sub
 
-    ' Symbols that the slips drew wrong: the Code 93 table (Y and the $ shift), the Code 39
-    ' Extended map index, the Code 93 Extended check weights of a shift (C, then K), FNC1 drawn
-    ' twice, the switch to set A, the Code 128 table entries, and the ANSI code 128 past the
-    ' end of the Extended maps, which is dropped.
+    ' Symbols that rest on single entries and rules: the Code 93 table (Y and the $ shift), the
+    ' Code 39 Extended map index, the Code 93 Extended check weights of a shift (C, then K),
+    ' FNC1 drawn once, the switch to set A, the Code 128 table entries, and the ANSI code 128
+    ' past the end of the Extended maps, which is dropped.
     <Theory>
     <InlineData(tbarType.CODE93, "XYZ", BarcodeFormat.CODE_93, "XYZ")>
     <InlineData(tbarType.CODE93EXT, "A" & ChrW(1) & "B", BarcodeFormat.CODE_93, "A" & ChrW(1) & "B")>
@@ -99,7 +99,7 @@ Public Class Rbarcode1DTests
     <InlineData(tbarType.CODE128, "A""B\C|D", BarcodeFormat.CODE_128, "A""B\C|D")>
     <InlineData(tbarType.BAR39EXT, "A" & ChrW(8364) & "B", BarcodeFormat.CODE_39, "AB")>
     <InlineData(tbarType.CODE93EXT, "A" & ChrW(8364) & "B", BarcodeFormat.CODE_93, "AB")>
-    Public Sub MendedSlips(ByVal type As tbarType, ByVal code As String, ByVal format As BarcodeFormat, ByVal expected As String)
+    Public Sub DecodesTableEntriesAndShifts(ByVal type As tbarType, ByVal code As String, ByVal format As BarcodeFormat, ByVal expected As String)
         Assert.Equal(expected, Decode(Save(Control(type, code)), format))
     End Sub
 

@@ -10,7 +10,7 @@ using SELTANIA.RSS;
 using Xunit;
 
 /// <summary>
-/// The 2D component (issue 5). No decoder here reads a 2D component, so the module rows are compared
+/// The 2D component. No decoder here reads a 2D component, so the module rows are compared
 /// with the standard's rows for the same data as `zint --dump` prints them, kept as the first 16 hex
 /// digits of the MD5 of the rows, each cut at the symbol's left edge and after its last dark module,
 /// joined by newlines.
